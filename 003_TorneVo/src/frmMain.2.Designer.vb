@@ -1,0 +1,75 @@
+Partial Class frmMain
+    Inherits LorvoRia.cMainBqaClnt
+
+    Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
+    Friend WithEvents labStatus As System.Windows.Forms.Label
+    Friend WithEvents chbShowVideo As System.Windows.Forms.CheckBox
+
+    Friend WithEvents tbBqUsr As System.Windows.Forms.TextBox
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents tbBqPwd As System.Windows.Forms.TextBox
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents tbBqIpa As System.Windows.Forms.TextBox
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents ComboAuthType As System.Windows.Forms.ComboBox
+    Friend WithEvents cbConnect As System.Windows.Forms.Button
+    Friend WithEvents cmbBqCams As System.Windows.Forms.ComboBox
+    Friend WithEvents lblCamNames As System.Windows.Forms.Label
+
+    Friend WithEvents timAutoConnect As System.Windows.Forms.Timer
+    Friend WithEvents panAudioSend As System.Windows.Forms.Panel
+    Friend WithEvents cbAudioSpeakingOff As System.Windows.Forms.Button
+    Friend WithEvents cbAudioSpeakingOn As System.Windows.Forms.Button
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents panAudioReceive As System.Windows.Forms.Panel
+    Friend WithEvents cbAudioListeningOff As System.Windows.Forms.Button
+    Friend WithEvents cbAudioListeningOn As System.Windows.Forms.Button
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents chkActiveInactive As System.Windows.Forms.CheckBox
+    Friend WithEvents lblAlarmActive As System.Windows.Forms.Label
+    Friend WithEvents btnOUT1 As System.Windows.Forms.Button
+    Friend WithEvents btnOUT2 As System.Windows.Forms.Button
+    Friend WithEvents btnOUT3 As System.Windows.Forms.Button
+    Friend WithEvents btnOUT4 As System.Windows.Forms.Button
+    Friend WithEvents btnIN4 As System.Windows.Forms.Button
+    Friend WithEvents btnIN3 As System.Windows.Forms.Button
+    Friend WithEvents btnIN2 As System.Windows.Forms.Button
+    Friend WithEvents btnIN1 As System.Windows.Forms.Button
+    Friend WithEvents grpIO As System.Windows.Forms.GroupBox
+    Friend WithEvents cboPresets As System.Windows.Forms.ComboBox
+    Friend WithEvents lblPresets As System.Windows.Forms.Label
+    Friend WithEvents btnSetPreset As System.Windows.Forms.Button
+    Private WithEvents lbStatus As System.Windows.Forms.ListBox
+    Friend WithEvents tbIOAdressList As System.Windows.Forms.TextBox
+    Friend WithEvents Label14 As System.Windows.Forms.Label
+    Friend WithEvents Panel1 As System.Windows.Forms.Panel
+    Friend WithEvents btnOUT5 As System.Windows.Forms.Button
+    Friend WithEvents btnOUT6 As System.Windows.Forms.Button
+    Friend WithEvents btnOUT7 As System.Windows.Forms.Button
+    Friend WithEvents btnOUT8 As System.Windows.Forms.Button
+    Friend WithEvents btnIN8 As System.Windows.Forms.Button
+    Friend WithEvents btnIN5 As System.Windows.Forms.Button
+    Friend WithEvents btnIN7 As System.Windows.Forms.Button
+    Friend WithEvents btnIN6 As System.Windows.Forms.Button
+    Friend WithEvents tcBQA As System.Windows.Forms.TabControl
+    Friend WithEvents tcpIO As System.Windows.Forms.TabPage
+    Friend WithEvents tcpStatus As System.Windows.Forms.TabPage
+    Friend WithEvents tcpPTZ As System.Windows.Forms.TabPage
+    Friend WithEvents grpPTZ As System.Windows.Forms.GroupBox
+    Friend WithEvents btnHome As System.Windows.Forms.Button
+    Friend WithEvents btnZoomPlus As System.Windows.Forms.Button
+    Friend WithEvents btnZoomMinus As System.Windows.Forms.Button
+    Friend WithEvents btnUp As System.Windows.Forms.Button
+    Friend WithEvents btnRight As System.Windows.Forms.Button
+    Friend WithEvents btnLeft As System.Windows.Forms.Button
+    Friend WithEvents btnDown As System.Windows.Forms.Button
+    Friend WithEvents grpMoveContinuesly As System.Windows.Forms.GroupBox
+    Friend WithEvents txtZOOMSpeed As System.Windows.Forms.TextBox
+    Friend WithEvents txtZOOMValue As System.Windows.Forms.TextBox
+    Friend WithEvents txtTILTSpeed As System.Windows.Forms.TextBox
+    Friend WithEvents txtTILTValue As System.Windows.Forms.TextBox
+    Friend WithEvents txtPANSpeed As System.Windows.Forms.TextBox
+    Friend WithEvents txtPANValue As System.Windows.Forms.TextBox
+    Friend WithEvents btnStopMove As System.Windows.Forms.Button
+End Class
