@@ -1,6 +1,6 @@
 Imports AccVbLib
 
-Public Module TelveRen
+Public Module TelveRenGlobal
 #Region "Publized form instances"
 	Public TcpMgr As New frmTcpMgr
 	Public NetworkAdaptors As New frmNetworkAdaptors

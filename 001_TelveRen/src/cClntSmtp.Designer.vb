@@ -8,12 +8,12 @@ Partial Class cClntSmtp
 		Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(cClntSmtp))
 		Me.ToolTip1 = New System.Windows.Forms.ToolTip(components)
 		Me.cbCheckServer = New System.Windows.Forms.Button()
-		Me.rtb = New MellaVik.DraleVo()
+		Me.rtb = New AccVbLib.DraleVo()
 		Me.tbSmtpServer = New System.Windows.Forms.TextBox()
 		Me.tbEmailFrom = New System.Windows.Forms.TextBox()
 		Me.tbEmailTo = New System.Windows.Forms.TextBox()
 		Me.tbSmtpUsr = New System.Windows.Forms.TextBox()
-		Me.tbSmtpPwd = New MellaVik.ctlSecurePwdEdit()
+		Me.tbSmtpPwd = New AccVbLib.ctlSecurePwdEdit()
 		Me.NudSmtpPort = New System.Windows.Forms.NumericUpDown()
 		Me.chbSmtpTLS = New System.Windows.Forms.CheckBox()
 		Me.labMailSender = New System.Windows.Forms.Label()
@@ -24,7 +24,7 @@ Partial Class cClntSmtp
 		Me.labSmtpPwd = New System.Windows.Forms.Label()
 		Me.chbEnable = New System.Windows.Forms.CheckBox()
 		Me.cbSendEmail = New System.Windows.Forms.Button()
-		Me.progress = New MellaVik.ctlProgressBar()
+		Me.progress = New AccVbLib.ctlProgressBar()
 		Me.labOpenTasks = New System.Windows.Forms.Label()
 		Me.SecurityProtocolTypeSelector = New TelveRen.ctlSecurityProtocolTypeSelector()
 		Me.chbAcceptAllServerCertificates = New System.Windows.Forms.CheckBox()
@@ -354,11 +354,11 @@ Partial Class cClntSmtp
 	Public ToolTip1 As System.Windows.Forms.ToolTip
 #End Region
     Public WithEvents cbCheckServer As System.Windows.Forms.Button
-    Public WithEvents rtb As MellaVik.DraleVo
+    Public WithEvents rtb As AccVbLib.DraleVo
     Public WithEvents tbSmtpServer As System.Windows.Forms.TextBox
     Public WithEvents tbEmailFrom As System.Windows.Forms.TextBox
     Public WithEvents tbEmailTo As System.Windows.Forms.TextBox
-    Public WithEvents tbSmtpPwd As MellaVik.ctlSecurePwdEdit
+    Public WithEvents tbSmtpPwd As AccVbLib.ctlSecurePwdEdit
     Public WithEvents labSmtpPwd As System.Windows.Forms.Label
     Public WithEvents labPort As System.Windows.Forms.Label
     Public WithEvents labSmtpServerAddress As System.Windows.Forms.Label
@@ -370,7 +370,7 @@ Partial Class cClntSmtp
     Public WithEvents chbSmtpTLS As System.Windows.Forms.CheckBox
     Public WithEvents cbSendEmail As System.Windows.Forms.Button
     Public WithEvents chbEnable As System.Windows.Forms.CheckBox
-    Friend WithEvents progress As MellaVik.ctlProgressBar
+    Friend WithEvents progress As AccVbLib.ctlProgressBar
     Friend WithEvents labOpenTasks As Label
     Public WithEvents SecurityProtocolTypeSelector As ctlSecurityProtocolTypeSelector
     Public WithEvents chbAcceptAllServerCertificates As CheckBox

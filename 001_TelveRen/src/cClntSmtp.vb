@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Net.Mail
 
 Public Class cClntSmtp
-    Inherits MellaVik.MideViaForm
+    Inherits AccVbLib.AccVbForm
 
 #Region "Member variables"
     Private WithEvents m_oSmtp As SmtpClient
@@ -23,7 +23,7 @@ Public Class cClntSmtp
 #Region "Constructor and destructor"
     Public Sub New()
         Call InitializeComponent()
-        MellaVik.MellaVik.TimerMgr.Subscribe(CType(Me, MellaVik.ITimer), MellaVik.frmTimerMgr.TIMER_TYPE.TimerEveryneSecond)
+        AccVbLib.AccVbLib.TimerMgr.Subscribe(CType(Me, AccVbLib.ITimer), AccVbLib.frmTimerMgr.TIMER_TYPE.TimerEveryneSecond)
     End Sub
 
 #End Region
@@ -110,7 +110,7 @@ Public Class cClntSmtp
             labOpenTasks.Text = f_ml.GetText(172, "Bitte warten Sie, bis %0 Mails gesendet wurden", m_qEmailTasks.Count)
             progress.Progress(m_iMaxQueueLen - m_qEmailTasks.Count, m_iMaxQueueLen)
         Catch ex As Exception
-            EmailError("Couldn't send email '" & MailMessage.Subject & "' to " & MailMessage.To.ToString & " because " & MellaVik.MellaVik.MideVia_ToString(ex, False), bCheckServerViaTestmail)
+            EmailError("Couldn't send email '" & MailMessage.Subject & "' to " & MailMessage.To.ToString & " because " & AccVbLib.AccVbLib.AccVb_ToString(ex, False), bCheckServerViaTestmail)
             Return False
         End Try
         Return True
@@ -134,7 +134,7 @@ Public Class cClntSmtp
 
   Public Sub EmailError(ByRef sErr As String, Optional ByVal bCheckServerViaTestmail As Boolean = False)
         DisplayNewStatus(sErr)
-        MellaVik.MellaVik.LogMgr.LogMsg(Me, "ClntSmtp.EmailError: " & sErr, 2)
+        AccVbLib.AccVbLib.LogMgr.LogMsg(Me, "ClntSmtp.EmailError: " & sErr, 2)
 
         If bCheckServerViaTestmail Then
             cbCheckServer.BackColor = Color.Red
@@ -152,7 +152,7 @@ Public Class cClntSmtp
         progress.Progress(-1, 1)
         If m_oSmtp Is Nothing Then Exit Sub
         Call DisplayNewStatus("Sending of email was stopped")
-        Call MellaVik.MellaVik.LogMgr.LogMsg(Me, "ClntSmtp.StopEmail: Sending of email was stopped", 2)
+        Call AccVbLib.AccVbLib.LogMgr.LogMsg(Me, "ClntSmtp.StopEmail: Sending of email was stopped", 2)
 
         If (m_smtpmode = eSMTPMODE.SMTPMODE_CheckServer) Then
             cbCheckServer.BackColor = Color.White
@@ -201,7 +201,7 @@ Public Class cClntSmtp
     End Enum
 
     'TimerEvent
-    Private Sub cClntSmtp_evTimer(ByRef eTimerType As MellaVik.frmTimerMgr.TIMER_TYPE, ByRef dblTimerValue As Double) Handles MyBase.evTimer
+    Private Sub cClntSmtp_evTimer(ByRef eTimerType As AccVbLib.frmTimerMgr.TIMER_TYPE, ByRef dblTimerValue As Double) Handles MyBase.evTimer
         Dim oMailMessage As cEmailTask
         'Check queue
         If m_smtpmode <> cClntSmtp.eSMTPMODE.SMTPMODE_Idle Then Exit Sub
@@ -239,7 +239,7 @@ Public Class cClntSmtp
             labOpenTasks.Text = f_ml.GetText(172, "Bitte warten Sie, bis %0 Mails gesendet wurden", m_qEmailTasks.Count)
             progress.Progress(m_iMaxQueueLen - m_qEmailTasks.Count, m_iMaxQueueLen)
         Catch ex As Exception
-            EmailError(MellaVik.MellaVik.MideVia_ToString(ex, False), m_smtpmode = cClntSmtp.eSMTPMODE.SMTPMODE_CheckServer)
+            EmailError(AccVbLib.AccVbLib.AccVb_ToString(ex, False), m_smtpmode = cClntSmtp.eSMTPMODE.SMTPMODE_CheckServer)
         End Try
     End Sub
 
@@ -257,7 +257,7 @@ Public Class cClntSmtp
         eMode = CType(e.UserState, eSMTPMODE)
 
         If Not e.Error Is Nothing Then
-            sError = MellaVik.MellaVik.MideVia_ToString(e.Error, False)
+            sError = AccVbLib.AccVbLib.AccVb_ToString(e.Error, False)
             EmailError("Couldn't send email because " & sError, m_smtpmode = cClntSmtp.eSMTPMODE.SMTPMODE_CheckServer)
         Else
             Select Case eMode
@@ -287,7 +287,7 @@ Public Class cClntSmtp
 
 #Region "Configuration Form"
   Private Sub Me_evLanguage() Handles MyBase.evLanguage
-    Me.Text = " " + MellaVik.MellaVik.MideVia_AppFamily + " " + MellaVik.MellaVik.MideVia_AppComponent + " - " + f_ml.GetRow(161, "Konfiguration SMTP-Client")
+    Me.Text = " " + AccVbLib.AccVbLib.AccVb_AppFamily + " " + AccVbLib.AccVbLib.AccVb_AppComponent + " - " + f_ml.GetRow(161, "Konfiguration SMTP-Client")
     labSmtpServerAddress.Text = f_ml.GetRow(164, "Adresse des SMTP-Servers:")
     labPort.Text = f_ml.GetRow(166, "Port:")
         labSmtpUsr.Text = f_ml.GetRow(167, "SMTP Benutzername:")

@@ -1,4 +1,4 @@
-Imports RalvibexVbLib
+Imports AccVbLib
 
 Public Class cRcpClntNplBase
   Inherits cRcpBase
@@ -18,7 +18,7 @@ Public Class cRcpClntNplBase
   Private m_sRemoteLocalIp As String = ""
   Private m_sRemoteMachineName As String = ""
   Private m_bEncrypt As Boolean = False
-  Dim WithEvents m_oDefragLines As New RalvibexVbLib.cDefragLines
+  Dim WithEvents m_oDefragLines As New AccVbLib.cDefragLines
   '-----------------------------------------------------------------------------------------------
   Public Sub New(ByRef sLocalRcpEndpoint As String, ByRef sRcpName As String, ByRef sMyLoginName As String, _
                  ByRef sRcpKey As String, ByRef sMinRemoteVersion As String)
@@ -127,7 +127,7 @@ Public Class cRcpClntNplBase
       If Len(sCaller) Then
         sCaller = " by " & sCaller
       End If
-      CloseConnection(cRcpBase.DISCONNECTREASON.DCR_PROTNOTE, "RcpLogout was called" & sCaller & _
+      CloseConnection(cRcpBase.DISCONNECTREASON.DCR_LOGOUTFORCED, "RcpLogout was called" & sCaller & _
         " in connection status " & m_eConStat.ToString, True)
     End If
   End Sub
@@ -185,14 +185,14 @@ Public Class cRcpClntNplBase
   <Obsolete("please use event evRcpDisconnectX instead")>
   Protected Event evRcpDisconnect()
   Protected Event evRcpDisconnectX(eReason As DISCONNECTREASON, ByRef sReason As String)
-  <Obsolete("Use cRalvibexVbClass.evTimer instead!")>
+  <Obsolete("Use cAccVbClass.evTimer instead!")>
   Protected Event evRcpTimer(ByRef eTimerType As frmTimerMgr.TIMER_TYPE, ByRef dblTimerValue As Double)
   '-----------------------------------------------------------------------------------------------
   Protected Sub UnrequestedResponse(ByRef sLine As String, Optional ByVal sStatus As String = "")
     If Len(sStatus) Then
       sStatus = " in status " & sStatus
     End If
-    LogMgr.LogMsg(Me, RemoteRcpEndpointDescription & " has sent '" & RalvibexVb_Escaping(sLine) & _
+    LogMgr.LogMsg(Me, RemoteRcpEndpointDescription & " has sent '" & AccVb_Escaping(sLine) & _
                     "', but " & LocalRcpEndpointDescription & " was not expecting this" & sStatus & _
                     ".", 2)
   End Sub
@@ -222,13 +222,13 @@ Public Class cRcpClntNplBase
               Case cRcpClntNplBase.CONSTAT.CONSTAT_LOGOUT
                 '---no popup if a logout times out. We will force it and close tis connection
               Case Else
-                RalvibexVb_Msg(Me, MSGLEVEL.MSG_CRITICAL, p_sLocalRcpEndpoint, _
+                AccVb_Msg(Me, MSGLEVEL.MSG_CRITICAL, p_sLocalRcpEndpoint, _
                     f_ml.GetText(142, "Timeout bei Verbindung zu '%0' im Zustand %1 nach Absenden von '%2'", _
                       RemoteRcpEndpointDescription, m_eConStat.ToString, m_sLastSentCmd), _
                       f_ml.GetText(122, "Bitte prüfen Sie die Netzwerkverbindungen"), _
                       Nothing, "", "RcpErr_" & p_sRcpName & "_Timeout")
             End Select
-            CloseConnection(cRcpBase.DISCONNECTREASON.DCR_TIMEOUT, _
+            CloseConnection(cRcpBase.DISCONNECTREASON.DCR_CMDTIMEOUT, _
                 "Timeout in state " & m_eConStat.ToString & " after sending '" & m_sLastSentCmd & "'", True)
           End If 'Timeout>currentsec
         End If 'timeout<>0
@@ -311,7 +311,7 @@ Public Class cRcpClntNplBase
           Next
         End If
         RcpSendCmd("get version" & vbTab _
-            & "product=" & RalvibexVbLib.RalvibexVb_AppFamily & "_" & RalvibexVbLib.RalvibexVb_AppComponent & vbTab _
+            & "product=" & AccVbLib.AccVb_AppFamily & "_" & AccVbLib.AccVb_AppComponent & vbTab _
             & "version=" & My.Application.Info.Version.ToString & vbTab _
             & "machinename=" & Environment.MachineName & vbTab _
             & "protocol=" & p_sRcpName & vbTab _
@@ -342,11 +342,11 @@ Public Class cRcpClntNplBase
             If m_eConStat = CONSTAT.CONSTAT_CHECKVER Then
               m_sRemoteProduct = .GetValue("product", "")
               m_sRemoteProtocol = .GetValue("protocol", "")
-              m_sRemoteVersion = RalvibexVb_UniformVersion(.GetValue("version", ""))
+              m_sRemoteVersion = AccVb_UniformVersion(.GetValue("version", ""))
               m_sRemoteLocalIp = .GetValue("localipa", "")
               m_sRemoteMachineName = .GetValue("machinename", "")
-              If Not RalvibexVb_CheckVersion(m_sRemoteVersion, m_sMinRemoteVersion, MSGLEVEL.MSG_CRITICAL) Then
-                RalvibexVb_Msg(Me, MSGLEVEL.MSG_CRITICAL, f_ml.GetText(146, "Versionskontrolle Protokoll") & " " & p_sRcpName, _
+              If Not AccVb_CheckVersion(m_sRemoteVersion, m_sMinRemoteVersion, MSGLEVEL.MSG_CRITICAL) Then
+                AccVb_Msg(Me, MSGLEVEL.MSG_CRITICAL, f_ml.GetText(146, "Versionskontrolle Protokoll") & " " & p_sRcpName, _
                     f_ml.GetText(144, "Der Arbeitsplatz '%0' läuft noch mit der veralteten Softwareversion " & _
                     "%1." & "\r" & _
                     "Die Funktionssicherheit ist dadurch eventuell beeinträchtigt.", _
@@ -368,14 +368,14 @@ Public Class cRcpClntNplBase
               SEC = New cSEC(m_sRcpKey)
               SEC.Encode(sAuth)
               DisposeObj(SEC)
-              sAuth = RalvibexVb_String2Hex(sAuth)
+              sAuth = AccVb_String2Hex(sAuth)
               RcpSendCmd("auth" & vbTab & "auth=" & sAuth, "", 30)
               SetStatus(CONSTAT.CONSTAT_AUTH)
             Else
               UnrequestedResponse(sLine)
             End If
           Case "auth failed"
-            ErrorHandler(DISCONNECTREASON.DCR_DATAFAILURE, "", _
+            ErrorHandler(DISCONNECTREASON.DCR_AUTHFAILED, "", _
                 f_ml.GetText(143, "Authentifizierung bei Gegenstelle %0 ist fehlgeschlagen. " & _
                 "Bitte RCP-Passwort prüfen!", RemoteRcpEndpointDescription))
           Case "login OK"
@@ -391,7 +391,7 @@ Public Class cRcpClntNplBase
             'Logout-------------------------------------------------------------
             If m_eConStat = cRcpClntNplBase.CONSTAT.CONSTAT_LOGOUT Then
               RaiseEvent evRcpLogoutOK()
-              CloseConnection(cRcpBase.DISCONNECTREASON.DCR_RIGHTLOGOUT, "logout OK", True)
+              CloseConnection(cRcpBase.DISCONNECTREASON.DCR_LOGOUTOK, "logout OK", True)
             Else
               UnrequestedResponse(sLine)
             End If
@@ -400,24 +400,24 @@ Public Class cRcpClntNplBase
               bProcessed = False
               RaiseEvent evRcpLineReceived(sLine, sRsp, sId, bProcessed)
             Else
-              LogMgr.LogMsg(Me, RemoteRcpEndpointDescription & " has sent '" & RalvibexVb_Escaping(sLine) & _
+              LogMgr.LogMsg(Me, RemoteRcpEndpointDescription & " has sent '" & AccVb_Escaping(sLine) & _
                           "', but " & LocalRcpEndpointDescription & " was not logged in.", _
                           2)
             End If
         End Select
         If Not bProcessed Then
           LogMgr.LogMsg(Me, LocalRcpEndpointDescription & " has received an unknown response from " & _
-            RemoteRcpEndpointDescription & " via " & p_sRcpName & ": " & RalvibexVb_Escaping(sLine), _
+            RemoteRcpEndpointDescription & " via " & p_sRcpName & ": " & AccVb_Escaping(sLine), _
             2)
         End If
       Catch Exception As Exception
-        RalvibexVb_Msg(Me, MSGLEVEL.MSG_FATAL, Me.GetType().ToString & ".cRcpClntNplBase.m_oDefragLines_evLineComplete", _
+        AccVb_Msg(Me, MSGLEVEL.MSG_FATAL, Me.GetType().ToString & ".cRcpClntNplBase.m_oDefragLines_evLineComplete", _
           Exception.ToString, "?", Nothing, _
           "Remote endpoint: " & RemoteRcpEndpointDescription & vbLf & _
           "Login name: " & m_sMyLoginName & vbLf & _
           "Connection index: " & CStr(TcpIndex) & vbLf & _
           "Connection status: " & m_eConStat.ToString & vbLf & _
-          "Received RCP line: " & RalvibexVb_Escaping(sLine), "RcpErr_ExceptionLineComplete", , True, True)
+          "Received RCP line: " & AccVb_Escaping(sLine), "RcpErr_ExceptionLineComplete", , True, True)
       End Try
     End With
     DisposeObj(oLine)

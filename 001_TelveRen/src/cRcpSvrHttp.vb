@@ -1,4 +1,4 @@
-Imports RalvibexVbLib.RalvibexVbLib
+Imports AccVbLib.AccVbLib
 
 ''' <summary>Protokoll-Server für HTTP. Zuständig für Verbindungen via TCP/IP </summary>
 Partial Public Class cRcpSvrHttp
@@ -25,7 +25,7 @@ Partial Public Class cRcpSvrHttp
 
     Sub New(ByVal sHttpRootDir As String)
         Me.New()
-        RalvibexVb_AddBackslash(sHttpRootDir)
+        AccVb_AddBackslash(sHttpRootDir)
         m_sRootDir = sHttpRootDir
     End Sub
 
@@ -95,7 +95,7 @@ Partial Public Class cRcpSvrHttp
     ''' (Protokoll-bzw.) Objekt löschen - bin fertig (oder cTcp will aufräumen) 
     ''' </summary>
     Private Sub EventhandlerDispose()
-        RalvibexVbLib.cObjectMgr.DisposeObj(Of RalvibexVbLib.cDefragLines)(m_oDefragLines)
+        AccVbLib.cObjectMgr.DisposeObj(Of AccVbLib.cDefragLines)(m_oDefragLines)
     End Sub
 
 #End Region
@@ -107,7 +107,7 @@ Partial Public Class cRcpSvrHttp
 
 
 #Region "m_oDefragLines"
-    Private WithEvents m_oDefragLines As RalvibexVbLib.cDefragLines
+    Private WithEvents m_oDefragLines As AccVbLib.cDefragLines
 
     ''' <summary>Mach was Sinnvolles mit einer Zeile</summary>
     ''' <param name="sLine">Die gesammelte Zeile</param>
@@ -140,7 +140,7 @@ Partial Public Class cRcpSvrHttp
         Dim bDataIsHandled As Boolean = False
         ' A subscriber may supply the bytes itself, or set the handled flag and answer completely
         ' on its own. In that case nothing more is sent here.
-        TelveRen_AnnounceHttpRequest(Me, sPath, sQuery, bData, bDataIsHandled)
+        TcpMgr.TelveRen_AnnounceHttpRequest(Me, sPath, sQuery, bData, bDataIsHandled)
         If bDataIsHandled = True Then Exit Sub
 
         If bData Is Nothing Then
@@ -192,7 +192,7 @@ Partial Public Class cRcpSvrHttp
             End If
 
             ' passen wir die Datei schon mal als Byteformat ein, das macht es einfacher!
-            bData = RalvibexVb_FileRead(sPath, False, True, False, "")
+            bData = AccVb_FileRead(sPath, False, True, False, "")
         End If
         '---------------------------------------------------------------
 

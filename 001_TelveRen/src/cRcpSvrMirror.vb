@@ -1,4 +1,4 @@
-Imports RalvibexVbLib.RalvibexVbLib
+Imports AccVbLib.AccVbLib
 
 ''' <summary>Spiegelserverprotokoll.</summary>
 Public Class cRcpSvrMirror
@@ -20,6 +20,14 @@ Public Class cRcpSvrMirror
     Private m_iMyStatusIdx As Integer                   ' idx in p_losStatus(), in dem der Client immer seinen aktuellen Status reintut
     Private m_i64Bytes As Long                            ' wieviele Bytes habe ich schon gemirrort?
 
+    Public Sub New()
+        MyBase.New(cnstLocalEndpoint, cnstRcpName, True)
+        m_iMyStatusIdx = p_losStatus.Count
+        p_losStatus.Add("")
+        AddHandler evTcpIncomingData, AddressOf EventhandlerTcpIncomingData
+        AddHandler evTcpError, AddressOf EventhandlerTcpError
+    End Sub
+
 
 #End Region
 
@@ -40,7 +48,7 @@ Public Class cRcpSvrMirror
             Static sData2 As String = ""
             ' Ich brauche eine vollständige Zeile, um zu sehen, ob das eins für mich ist
             sData2 &= sData
-            bTcpIdentified = RalvibexVb_IsThisForMe(sData2, p_sRemoteRcpEndpoint, p_sLocalRcpEndpoint, p_sLocalRcpEndpoint, "")
+            bTcpIdentified = AccVb_IsThisForMe(sData2, p_sRemoteRcpEndpoint, p_sLocalRcpEndpoint, p_sLocalRcpEndpoint, "")
             If bTcpIdentified Then
                 ' fein, das ist für mich
                 bThisIsForMe = True
@@ -94,7 +102,7 @@ Public Class cRcpSvrMirror
         ' The remote endpoint is added only to the message box text. The status line above gets
         ' the message without it.
         sMsg &= f_ml.GetRow(97, ", Gegenstelle: ") & RemoteRcpEndpointDescription
-        RalvibexVb_Msg(Me, MSGLEVEL.Err, f_ml.GetRow(99, "Protokoll-Modul") & " " & p_sLocalRcpEndpoint, sModule & sMsg, "", Nothing, "", "RcpErrSvrMirror", MSG_ACCEPTSTAT.OK, True, True)
+        AccVb_Msg(Me, MSGLEVEL.Err, f_ml.GetRow(99, "Protokoll-Modul") & " " & p_sLocalRcpEndpoint, sModule & sMsg, "", Nothing, "", "RcpErrSvrMirror", MSG_ACCEPTSTAT.OK, True, True)
     End Sub
 
 #End Region

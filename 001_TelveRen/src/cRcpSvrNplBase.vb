@@ -176,7 +176,7 @@ Public Class cRcpSvrNplBase
                                            CStr(i64RcpTimeout), RemoteRcpEndpointDescription),
                               f_ml.GetText(122, "Bitte prüfen Sie die Netzwerkverbindungen"),
                               sMsgId:="RcpErr_" & p_sRcpName & "_Timeout")
-                    CloseConnection(DISCONNECTREASON.DCR_TIMEOUT,
+                    CloseConnection(DISCONNECTREASON.DCR_CMDTIMEOUT,
                                     "Timeout: No incoming data for " & CStr(i64RcpTimeout) & " seconds",
                                     True)
                 End If
@@ -290,7 +290,7 @@ Public Class cRcpSvrNplBase
 
     Private Sub EventhandlerTcpClosed()
         If IsDisposed() Then Exit Sub
-        CloseConnection(DISCONNECTREASON.DCR_TCPCLOSE, "EventhandlerTcpClosed")
+        CloseConnection(DISCONNECTREASON.DCR_TCPCLOSED, "EventhandlerTcpClosed")
     End Sub
 
     Private Sub EventhandlerDispose()
@@ -477,7 +477,7 @@ Public Class cRcpSvrNplBase
                 End If
 
             Case "disconnect"
-                CloseConnection(DISCONNECTREASON.DCR_REMOTECOMMAND, "cmd=disconnect received", True)
+                CloseConnection(DISCONNECTREASON.DCR_DISCONNECTRECEIVED, "cmd=disconnect received", True)
 
             Case Else
                 If m_eConStat = CONSTAT.CONSTAT_AUTHVALID Then

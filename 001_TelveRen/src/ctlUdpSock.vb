@@ -2,9 +2,9 @@ Option Explicit On
 Option Infer Off
 Option Strict On
 
-Imports RalvibexVbLib
-Imports RalvibexVbLib.RalvibexVbLib
-Imports RalvibexVbLib.DateAndTimeLib
+Imports AccVbLib
+Imports AccVbLib.AccVbLib
+Imports AccVbLib.DateAndTimeLib
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
@@ -537,7 +537,7 @@ Public Class ctlUdpSock
     ' Drops the first four characters of the enum name before display.
     sb.AppendLine("Status of DNS query: " & RemoteHostNameStatus.ToString.Substring(4))
 
-    Dim tls As frmPopupMsg = RalvibexVb_TextDisplay(sb.ToString, "UDP/IP socket status", 10, -36, 640, 240, True, 0D)
+    Dim tls As frmPopupMsg = AccVb_TextDisplay(sb.ToString, "UDP/IP socket status", 10, -36, 640, 240, True, 0D)
     tls.rtb.Font = New Font(FontFamily.GenericMonospace, 10)
   End Sub
 

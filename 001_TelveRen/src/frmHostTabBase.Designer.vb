@@ -1,6 +1,6 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmHostTabBase
-  Inherits MideViaLib.MideViaForm
+  Inherits AccVbLib.AccVbForm
 
   Private components As System.ComponentModel.IContainer
 
@@ -28,7 +28,7 @@ Partial Class frmHostTabBase
     Me.Label1 = New System.Windows.Forms.Label
     Me.cbNew = New System.Windows.Forms.Button
     Me.TableLayoutPanel2 = New System.Windows.Forms.TableLayoutPanel
-    Me.tbRcpPwd = New MideViaLib.ctlSecurePwdEdit
+    Me.tbRcpPwd = New AccVbLib.ctlSecurePwdEdit
     Me.Timer1 = New System.Windows.Forms.Timer(Me.components)
     Me.TableLayoutPanel2.SuspendLayout()
     Me.SuspendLayout()
@@ -487,7 +487,7 @@ Partial Class frmHostTabBase
 
   End Sub
   Public ToolTip1 As System.Windows.Forms.ToolTip
-  Public WithEvents tbRcpPwd As MideViaLib.ctlSecurePwdEdit
+  Public WithEvents tbRcpPwd As AccVbLib.ctlSecurePwdEdit
   Public WithEvents tbTcpPort As System.Windows.Forms.TextBox
   Public WithEvents chbEncryption As System.Windows.Forms.CheckBox
   Public WithEvents tbNewHostName As System.Windows.Forms.TextBox

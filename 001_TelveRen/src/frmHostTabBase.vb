@@ -2,7 +2,7 @@ Public Class frmHostTabBase
 
 
   Private Const HOSTTABKEY As String = "<HOSTTAB-KEY-PLACEHOLDER>"
-  Protected p_oHosts As MideViaLib.cStringList
+  Protected p_oHosts As AccVbLib.cStringList
 
 #Region " Member Variables"
   Private m_bInitialised As Boolean = False
@@ -68,7 +68,7 @@ Public Class frmHostTabBase
 #Region " Dispose Event"
   Private Sub Me_evDispose(ByVal bDisposing As Boolean) Handles MyBase.evDispose
 
-    MideViaLib.cObjectMgr.DisposeObj(p_oHosts)
+    AccVbLib.cObjectMgr.DisposeObj(p_oHosts)
 
   End Sub
 #End Region
@@ -95,9 +95,9 @@ Public Class frmHostTabBase
       'handle service definitions file first!
       If Len(sHostServiceDefinitionFileName) Then
         If System.IO.File.Exists(sHostServiceDefinitionFileName) Then
-          sFileData = MideViaLib.MideVia_LoadStringFromFile(sHostServiceDefinitionFileName, True)
+          sFileData = AccVbLib.AccVb_LoadStringFromFile(sHostServiceDefinitionFileName, True)
           If Len(sFileData) Then
-            sFileData = MideViaLib.MideVia_NormalizeLineEndingsToLf(sFileData)
+            sFileData = AccVbLib.AccVb_NormalizeLineEndingsToLf(sFileData)
             m_asServiceDefinitions = Split(sFileData, vbLf)
 
             'm_asServiceTokens becomes the semaphore, that stands for initialising:
@@ -122,14 +122,14 @@ Public Class frmHostTabBase
             Next
           Else
             'Datei ist leer
-            MideViaLib.MideVia_Msg(Me, MideViaLib.MSGLEVEL.MSGLEVEL_ERROR, "HostTab", _
+            AccVbLib.AccVb_Msg(Me, AccVbLib.MSGLEVEL.MSGLEVEL_ERROR, "HostTab", _
                         f_ml.GetText(54, "Die Datei\n\n\t'%0'\n\nmit den Dienst-Definitionen zur Host-Tabelle ist leer oder konnte nicht geladen werden.\nEventuell ist die Funktion dieser Software dadurch eingeschränkt.", _
                                      New String() {sHostServiceDefinitionFileName}), _
                         f_ml.GetText(55, "Bitte installieren Sie die fehlende Datei\nund starten Sie die Anwendung erneut"))
           End If
         Else
           'Datei nicht gefunden
-          MideViaLib.MideVia_Msg(Me, MideViaLib.MSGLEVEL.MSGLEVEL_ERROR, "HostTab", _
+          AccVbLib.AccVb_Msg(Me, AccVbLib.MSGLEVEL.MSGLEVEL_ERROR, "HostTab", _
                       f_ml.GetText(56, "Die Datei\n\n\t'%0'\n\nmit den Dienst-Definitionen zur Host-Tabelle wurde nicht gefunden.\nEventuell ist die Funktion dieser Software dadurch eingeschränkt.", _
                                    New String() {sHostServiceDefinitionFileName}), _
                       f_ml.GetText(55, "Bitte installieren Sie die fehlende Datei\nund starten Sie die Anwendung erneut"))
@@ -408,7 +408,7 @@ Public Class frmHostTabBase
     ' - application family and component name,
     ' - the translated form name after a dash,
     ' - 5 spaces and the host table file name.
-    Me.Text = " " & MideViaLib.MideVia_AppFamily & " " & MideViaLib.MideVia_AppComponent & " - " & f_ml.GetRow(4, "Host-Tabelle bearbeiten") & Space(5) & m_sHostTabFileName
+    Me.Text = " " & AccVbLib.AccVb_AppFamily & " " & AccVbLib.AccVb_AppComponent & " - " & f_ml.GetRow(4, "Host-Tabelle bearbeiten") & Space(5) & m_sHostTabFileName
 
     If Me.m_asServiceDefinitions Is Nothing Then
       Exit Sub
@@ -417,7 +417,7 @@ Public Class frmHostTabBase
     Try
 
       'Translate service choice:
-      sLanguageTag = MideViaLib.MideVia_Language
+      sLanguageTag = AccVbLib.AccVb_Language
       lLangIdx = 0
       asLine = Split(m_asServiceDefinitions(0), vbTab)
       For i = 1 To UBound(asLine)
@@ -456,7 +456,7 @@ Public Class frmHostTabBase
     Catch ex
 
       'language error should not terminate GUI:
-      MideViaLib.MideVia_AppError("HostTab.LanguageHandler", ex.ToString())
+      AccVbLib.AccVb_AppError("HostTab.LanguageHandler", ex.ToString())
 
     End Try
 
@@ -483,18 +483,18 @@ Public Class frmHostTabBase
   End Sub
   Private Sub frmHostTab_FormClosed(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
 
-    Select Case MideViaLib.MideVia_AppStatus
+    Select Case AccVbLib.AccVb_AppStatus
       ' The timer subscription is removed only at shutdown, the only time the form really closes.
-      Case MideViaLib.APPSTATUS.APPSTATUS_CLOSING
+      Case AccVbLib.APPSTATUS.APPSTATUS_CLOSING
         ' Unregister timer
-        MideViaLib.TimerMgr.Unsubscribe(Me, MideViaLib.frmTimerMgr.TIMER_TYPE.TM_CHECK_HTAB_STATE)
+        AccVbLib.TimerMgr.Unsubscribe(Me, AccVbLib.frmTimerMgr.TIMER_TYPE.TM_CHECK_HTAB_STATE)
     End Select
 
   End Sub
   Private Sub frmHostTab_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
 
-    Select Case MideViaLib.MideVia_AppStatus
-      Case MideViaLib.APPSTATUS.APPSTATUS_CLOSING
+    Select Case AccVbLib.AccVb_AppStatus
+      Case AccVbLib.APPSTATUS.APPSTATUS_CLOSING
       Case Else
 
         LoadHostTab()
@@ -519,11 +519,11 @@ Public Class frmHostTabBase
     Dim sItem As String = ""
 
     If lbHostNames.SelectedIndex < 0 Then
-      If Not MideViaLib.MideVia_SilentMode Then
+      If Not AccVbLib.AccVb_SilentMode Then
         MsgBox(f_ml.GetText(31, _
                             "Bitte wählen Sie zuerst den Eintrag aus der Liste,\rder verschoben werden soll!"), _
                MsgBoxStyle.OkOnly, _
-               MideViaLib.MideVia_AppFamily & " - " & f_ml.GetRow(32, "Hosteintrag verschieben"))
+               AccVbLib.AccVb_AppFamily & " - " & f_ml.GetRow(32, "Hosteintrag verschieben"))
       End If
     ElseIf lbHostNames.SelectedIndex > 0 Then
 
@@ -532,7 +532,7 @@ Public Class frmHostTabBase
       ' the selection follows the item by name.
       p_oHosts.SwapItems(lbHostNames.SelectedIndex, lbHostNames.SelectedIndex + 1)
       StoreHostTab()
-      MideViaLib.MideVia_SelectListboxItem(lbHostNames, sItem, False)
+      AccVbLib.AccVb_SelectListboxItem(lbHostNames, sItem, False)
     End If
 
   End Sub
@@ -541,18 +541,18 @@ Public Class frmHostTabBase
     Dim sItem As String = ""
 
     If lbHostNames.SelectedIndex < 0 Then
-      If Not MideViaLib.MideVia_SilentMode Then
+      If Not AccVbLib.AccVb_SilentMode Then
         MsgBox(f_ml.GetText(31, _
                             "Bitte wählen Sie zuerst den Eintrag aus der Liste,\rder verschoben werden soll!"), _
                MsgBoxStyle.OkOnly, _
-               MideViaLib.MideVia_AppFamily & " - " & f_ml.GetRow(32, "Hosteintrag verschieben"))
+               AccVbLib.AccVb_AppFamily & " - " & f_ml.GetRow(32, "Hosteintrag verschieben"))
       End If
     ElseIf lbHostNames.SelectedIndex < lbHostNames.Items.Count - 1 Then
       sItem = lbHostNames.SelectedItem
       ' Swaps the selected row k + 1 with row k + 2 below it.
       p_oHosts.SwapItems(lbHostNames.SelectedIndex + 1, lbHostNames.SelectedIndex + 2)
       StoreHostTab()
-      MideViaLib.MideVia_SelectListboxItem(lbHostNames, sItem, False)
+      AccVbLib.AccVb_SelectListboxItem(lbHostNames, sItem, False)
     End If
 
   End Sub
@@ -562,20 +562,20 @@ Public Class frmHostTabBase
     Dim sItemToSelect As String = ""
 
     If Len(tbNewHostName.Text) = 0 Then
-      If Not MideViaLib.MideVia_SilentMode Then
+      If Not AccVbLib.AccVb_SilentMode Then
         MsgBox(f_ml.GetText(33, _
                             "Bitte tragen Sie zuerst den neuen Namen\rin das Eingabefeld über der Schaltfläche\r'%0' ein!", _
                             New String() {cbNew.Text}), _
                MsgBoxStyle.OkOnly, _
-               MideViaLib.MideVia_AppFamily & " - " & f_ml.GetRow(34, "Neuen Host anlegen"))
+               AccVbLib.AccVb_AppFamily & " - " & f_ml.GetRow(34, "Neuen Host anlegen"))
       End If
     ElseIf CheckHostName(tbNewHostName.Text) Then
-      If Not MideViaLib.MideVia_SilentMode Then
+      If Not AccVbLib.AccVb_SilentMode Then
         MsgBox(f_ml.GetText(35, _
                             "Der Host-Name '%0'\rwird bereits verwendet.\rBitte wählen Sie einen anderen Namen!", _
                             New String() {tbNewHostName.Text}), _
                MsgBoxStyle.OkOnly, _
-               MideViaLib.MideVia_AppFamily & " - " & f_ml.GetRow(34, "Neuen Host anlegen"))
+               AccVbLib.AccVb_AppFamily & " - " & f_ml.GetRow(34, "Neuen Host anlegen"))
       End If
     Else
       sItemToSelect = tbNewHostName.Text
@@ -587,7 +587,7 @@ Public Class frmHostTabBase
       ' The new row is appended after the last one; the list count equals the row count.
       p_oHosts.SetSubItem(lbHostNames.Items.Count + 1, HTCOLS.HT_HOSTNAME, tbNewHostName.Text)
       StoreHostTab()
-      MideViaLib.MideVia_SelectListboxItem(lbHostNames, sItemToSelect, False)
+      AccVbLib.AccVb_SelectListboxItem(lbHostNames, sItemToSelect, False)
     End If
 
   End Sub
@@ -596,27 +596,27 @@ Public Class frmHostTabBase
     Dim sItemToSelect As String = ""
 
     If Len(tbNewHostName.Text) = 0 Then
-      If Not MideViaLib.MideVia_SilentMode Then
+      If Not AccVbLib.AccVb_SilentMode Then
         MsgBox(f_ml.GetText(33, _
                             "Bitte tragen Sie zuerst den neuen Namen\rin das Eingabefeld über der Schaltfläche\r'%0' ein!", _
                             New String() {cbRename.Text}), _
                MsgBoxStyle.OkOnly, _
-               MideViaLib.MideVia_AppFamily & " - " & f_ml.GetRow(38, "Host umbenennen"))
+               AccVbLib.AccVb_AppFamily & " - " & f_ml.GetRow(38, "Host umbenennen"))
       End If
     ElseIf lbHostNames.SelectedIndex < 0 Then
-      If Not MideViaLib.MideVia_SilentMode Then
+      If Not AccVbLib.AccVb_SilentMode Then
         MsgBox(f_ml.GetText(39, _
                             "Bitte wählen Sie zuerst den Hostnamen aus der Liste,\rder umbenannt werden soll!"), _
                MsgBoxStyle.OkOnly, _
-               MideViaLib.MideVia_AppFamily & " - " & f_ml.GetRow(38, "Host umbenennen"))
+               AccVbLib.AccVb_AppFamily & " - " & f_ml.GetRow(38, "Host umbenennen"))
       End If
     ElseIf CheckHostName(tbNewHostName.Text) Then
-      If Not MideViaLib.MideVia_SilentMode Then
+      If Not AccVbLib.AccVb_SilentMode Then
         MsgBox(f_ml.GetText(35, _
                             "Der Host-Name '%0'\rwird bereits verwendet.\rBitte wählen Sie einen anderen Namen!", _
                             New String() {tbNewHostName.Text}), _
                MsgBoxStyle.OkOnly, _
-               MideViaLib.MideVia_AppFamily & " - " & f_ml.GetRow(38, "Host umbenennen"))
+               AccVbLib.AccVb_AppFamily & " - " & f_ml.GetRow(38, "Host umbenennen"))
       End If
     Else
       sItemToSelect = tbNewHostName.Text
@@ -627,7 +627,7 @@ Public Class frmHostTabBase
       sItemToSelect = Replace(sItemToSelect, ";", "_")
       p_oHosts.SetSubItem(lbHostNames.SelectedIndex + 1, HTCOLS.HT_HOSTNAME, tbNewHostName.Text)
       StoreHostTab()
-      MideViaLib.MideVia_SelectListboxItem(lbHostNames, sItemToSelect, False)
+      AccVbLib.AccVb_SelectListboxItem(lbHostNames, sItemToSelect, False)
     End If
 
   End Sub
@@ -644,7 +644,7 @@ Public Class frmHostTabBase
   End Sub
   Private Sub tbNewHostName_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles tbNewHostName.KeyPress
 
-    MideViaLib.MideVia_CheckKeyboardInput(e.KeyChar, "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789-_ " & vbBack)
+    AccVbLib.AccVb_CheckKeyboardInput(e.KeyChar, "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789-_ " & vbBack)
     ' A KeyChar of Chr(0) is marked as handled, so it never reaches the text box. vbBack is in the
     ' allowed set so that backspace keeps working.
     If e.KeyChar = Chr(0) Then e.Handled = True
@@ -669,7 +669,7 @@ Public Class frmHostTabBase
   Private Sub tbTcpPort_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles tbTcpPort.KeyPress
 
     ' Together with MaxLength 5, this allows at most five digits.
-    MideViaLib.MideVia_CheckKeyboardInput(e.KeyChar, "0123456789" & vbBack)
+    AccVbLib.AccVb_CheckKeyboardInput(e.KeyChar, "0123456789" & vbBack)
     If e.KeyChar = Chr(0) Then e.Handled = True
 
   End Sub
@@ -786,7 +786,7 @@ Public Class frmHostTabBase
     Static s_sHintList As String = ""
     Static s_oWindowState As System.Windows.Forms.FormWindowState = Windows.Forms.FormWindowState.Normal
 
-    Dim oIpTable As MideViaLib.cStringList
+    Dim oIpTable As AccVbLib.cStringList
     Dim bSomeWasAssigned As Boolean
     Dim sIp As String
     Dim i As Integer
@@ -812,14 +812,14 @@ Public Class frmHostTabBase
         Try
 
           'load hosts table:
-          p_oHosts = New MideViaLib.cStringList()
+          p_oHosts = New AccVbLib.cStringList()
           p_oHosts.sOperator = vbTab
           s_sHostTabInfo = LoadHostTab()
           ' sList is empty only when LoadHostTab found no file name or no file. A table created
           ' this way defaults to encryption.
           If Len(p_oHosts.sList) = 0 Then
             s_sHostTabInfo = ""
-            MideViaLib.LogMgr.LogMsg(Me, _
+            AccVbLib.LogMgr.LogMsg(Me, _
                                   "HostTab: No host data found in file '" & m_sHostTabFileName & "' -> create new HostTab...", _
                                   2)
 
@@ -862,7 +862,7 @@ Public Class frmHostTabBase
               m_sHostIp = NetworkAdaptors.GetSelectedIp()
               If Len(m_sHostIp) = 0 Then
                 'if user did not select from list, consider first one:
-                MideViaLib.MideVia_Msg(Me, MideViaLib.MSGLEVEL.MSGLEVEL_ERROR, f_ml.GetRow(43, "Auswahl IP-Adresse"), f_ml.GetRow(44, "Kein Eintrag gewählt!"))
+                AccVbLib.AccVb_Msg(Me, AccVbLib.MSGLEVEL.MSGLEVEL_ERROR, f_ml.GetRow(43, "Auswahl IP-Adresse"), f_ml.GetRow(44, "Kein Eintrag gewählt!"))
                 m_sHostIp = oIpTable.GetItem(1)
               End If
             End If
@@ -871,7 +871,7 @@ Public Class frmHostTabBase
           'check network connection
           If Len(m_sHostIp) = 0 Or m_sHostIp = "127.0.0.1" Then
             'no network connection:
-            MideViaLib.MideVia_Msg(Me, MideViaLib.MSGLEVEL.MSGLEVEL_ERROR, _
+            AccVbLib.AccVb_Msg(Me, AccVbLib.MSGLEVEL.MSGLEVEL_ERROR, _
                         f_ml.GetRow(45, "Netzwerkeinstellungen prüfen"), _
                         f_ml.GetRow(46, "Hinweis: Dieser PC hat keine feste IP-Adresse bzw. verfügt aktuell über keine Netzwerkanbindung."), _
                         f_ml.GetRow(47, "Damit stehen die Funktionen dieser Software nur eingeschränkt zur Verfügung"))
@@ -896,7 +896,7 @@ Public Class frmHostTabBase
           '===========================================================================
 
         Catch ex
-          MideViaLib.MideVia_Msg(Me, MideViaLib.MSGLEVEL.MSGLEVEL_ERROR, _
+          AccVbLib.AccVb_Msg(Me, AccVbLib.MSGLEVEL.MSGLEVEL_ERROR, _
                       f_ml.GetRow(48, "Host-Tabellen-Editor"), _
                       ex.ToString())
         End Try
@@ -931,7 +931,7 @@ Public Class frmHostTabBase
             'try with other name convention:
             sTestNewHostName = m_sHostName & "_" & j
 
-            MideViaLib.LogMgr.LogMsg(Me, _
+            AccVbLib.LogMgr.LogMsg(Me, _
                                   "HostTab: Host name '" & tbNewHostName.Text & "' is already in use " & _
                                   "for IP address '" & m_sHostIp & "'. So '" & sTestNewHostName & "' " & _
                                   "will be used as name alternativly.", _
@@ -948,7 +948,7 @@ Public Class frmHostTabBase
           StoreHostTab()
         End If
 
-        MideViaLib.MideVia_SelectListboxItem(lbHostNames, m_sHostName, False)
+        AccVbLib.AccVb_SelectListboxItem(lbHostNames, m_sHostName, False)
 
         m_lCheckHostTabState = 2
         Timer1.Start()
@@ -1024,7 +1024,7 @@ Public Class frmHostTabBase
               End If
             Else
               'Service token is not listed in the service definitions:
-              MideViaLib.MideVia_Msg(Me, MideViaLib.MSGLEVEL.MSGLEVEL_ERROR, _
+              AccVbLib.AccVb_Msg(Me, AccVbLib.MSGLEVEL.MSGLEVEL_ERROR, _
                           f_ml.GetRow(48, "Host-Tabellen-Editor"), _
                           f_ml.GetText(57, _
                                        "Der von dieser Anwendung gewünschte Diensttyp '%0' ist in der Host-Tabelle nicht vorgesehen.", _
@@ -1044,7 +1044,7 @@ Public Class frmHostTabBase
                                      f_ml.GetText(61, _
                                                   "%APPFAMILY% hilft Ihnen mit dem folgenden Formular, die Host-Tabelle zu bearbeiten ...")
 
-          MideViaLib.LogMgr.LogMsg(Me, s_sHintList, 2)
+          AccVbLib.LogMgr.LogMsg(Me, s_sHintList, 2)
 
           '===========================================================================
           'HOST TABLE STATE machine must be changed for a GUI after last Timer activity:
@@ -1070,7 +1070,7 @@ Public Class frmHostTabBase
 
         Timer1.Stop()
 
-        MideViaLib.MideVia_SelectListboxItem(lbHostNames, m_sHostName)
+        AccVbLib.AccVb_SelectListboxItem(lbHostNames, m_sHostName)
 
         m_lCheckHostTabState = 5
         Timer1.Start()
@@ -1080,10 +1080,10 @@ Public Class frmHostTabBase
 
         Timer1.Stop()
 
-        If Not MideViaLib.MideVia_SilentMode Then
+        If Not AccVbLib.AccVb_SilentMode Then
           MsgBox(s_sHintList, _
                  MsgBoxStyle.OkOnly, _
-                 MideViaLib.MideVia_AppFamily & " - " & f_ml.GetRow(62, "Hinweise zur Host-Tabelle"))
+                 AccVbLib.AccVb_AppFamily & " - " & f_ml.GetRow(62, "Hinweise zur Host-Tabelle"))
         End If
         Me.Hide()
 
@@ -1114,7 +1114,7 @@ Public Class frmHostTabBase
 
     Dim sHostName As String
     Dim sHostServices As String
-    Dim oIps As MideViaLib.cStringList
+    Dim oIps As AccVbLib.cStringList
     Dim lIdx As Integer
     Dim i As Integer
     Dim oStr As System.Text.StringBuilder
@@ -1151,7 +1151,7 @@ Public Class frmHostTabBase
 
       ' On this branch sList is never empty afterwards, so the first load differs from the initial
       ' "" and raises evHostTabChanged.
-      If Right(p_oHosts.sList, 2) <> vbCrLf Then
+      If Strings.Right(p_oHosts.sList, 2) <> vbCrLf Then
         p_oHosts.sList = p_oHosts.sList & vbCrLf
       End If
 
@@ -1163,7 +1163,7 @@ Public Class frmHostTabBase
       End If
 
       'now check each host entry:
-      oIps = New MideViaLib.cStringList
+      oIps = New AccVbLib.cStringList
       oIps.sSeparator = "."
       ' The loop runs backwards so that RemoveItem does not shift rows still to be visited. For
       ' example, removing row 3 of 5 leaves rows 1 and 2 where they are.
@@ -1217,7 +1217,7 @@ Public Class frmHostTabBase
           Next
         End If
       Next
-      MideViaLib.cObjectMgr.DisposeObj(oIps)
+      AccVbLib.cObjectMgr.DisposeObj(oIps)
     End If
 
     LoadHostTab = oStr.ToString()
@@ -1266,7 +1266,7 @@ Public Class frmHostTabBase
     ' this raises refills the detail fields.
     If lbHostNames.Items.Count > 0 Then
       If Len(sSelectedItem) Then
-        MideViaLib.MideVia_SelectListboxItem(lbHostNames, sSelectedItem)
+        AccVbLib.AccVb_SelectListboxItem(lbHostNames, sSelectedItem)
       End If
       If lbHostNames.SelectedIndex < 0 Then
         lbHostNames.SelectedIndex = 0
@@ -1318,11 +1318,11 @@ Public Class frmHostTabBase
   Private Sub DeleteHost()
 
     If lbHostNames.SelectedIndex < 0 Then
-      If Not MideViaLib.MideVia_SilentMode Then
+      If Not AccVbLib.AccVb_SilentMode Then
         MsgBox(f_ml.GetText(29, _
                             "Bitte wählen Sie zuerst den Eintrag aus der Liste,\rder gelöscht werden soll!"), _
                MsgBoxStyle.OkOnly, _
-               MideViaLib.MideVia_AppFamily & " - " & f_ml.GetRow(30, "Hosteintrag löschen"))
+               AccVbLib.AccVb_AppFamily & " - " & f_ml.GetRow(30, "Hosteintrag löschen"))
       End If
     Else
 

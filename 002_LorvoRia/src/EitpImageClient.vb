@@ -2,7 +2,7 @@ Option Explicit On
 Option Infer Off
 
 Imports TelveRen
-Imports MideViaLib
+Imports AccVbLib
 
 ''' <summary>Image Transfer Protocol </summary>
 ''' <history>
@@ -162,7 +162,7 @@ Public Class EitpImageClient
             sBq = oSl.GetValue("bq", "")
             sTc = oSl.GetValue("time", "")
             Dim sStatus As String = oSl.GetValue("status", "")
-            eType = MideVia_String2Int32(oSl.GetValue("type", ""))
+            eType = AccVb_String2Int32(oSl.GetValue("type", ""))
             cObjectMgr.DisposeObj(oSl)
             ' Any field the receiver omits becomes an empty string here, so the key no longer
             ' equals the pending one and the line is reported as an unexpected receipt.
@@ -193,7 +193,7 @@ Public Class EitpImageClient
         LogMgr.LogMsg(Me, Me.GetType.ToString + " with protocol " + p_sRcpName _
                     + " connected to " + RemoteRcpEndpointDescription + " receives TcpError: Status=" _
                     + GetStatus(-1) + ", Msg=" + sModule + sMsg, 3)
-        MideVia_Msg(Me, MSGLEVEL.FATALERR, MultiLang_Row(1290, "Protokoll-Modul") + " " + p_sLocalRcpEndpoint,
+        AccVb_Msg(Me, MSGLEVEL.FATALERR, MultiLang_Row(1290, "Protokoll-Modul") + " " + p_sLocalRcpEndpoint,
                   sModule + sMsg, "", Nothing, "", "RcpErrEITP2", accOkOnlyX, True, True)
         RaiseEvent evError(sModule + sMsg)
     End Sub

@@ -1,8 +1,8 @@
 Option Strict Off
 Option Explicit On 
 
-Imports RalvibexVbLib
-Imports RalvibexVbLib.RalvibexVbLib
+Imports AccVbLib
+Imports AccVbLib.AccVbLib
 
 ''' <summary>
 ''' BQA-RCP-Client der Vms verbindet sich zum BQA-RCP-Server eines BQA, der im SERVERLISTENER läuft

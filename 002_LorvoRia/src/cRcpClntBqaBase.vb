@@ -1,8 +1,8 @@
 Option Strict On
 Option Explicit On
 Imports TelveRen
-Imports RalvibexVbLib
-Imports RalvibexVbLib.RalvibexVbLib
+Imports AccVbLib
+Imports AccVbLib.AccVbLib
 
 ''' <summary>
 ''' Re-Implementierung von cRcpClntVb
@@ -48,7 +48,7 @@ Public Class cRcpClntBqaBase
         Me.m_sRcpPwd = sRcpPwd
         ' The index is stored as a number for the select command. The log line uses the string as
         ' given.
-        Me.m_lBqaIndex = RalvibexVb_String2Int32(sBqaIndex)
+        Me.m_lBqaIndex = AccVb_String2Int32(sBqaIndex)
         sMsg = "Connect " & p_sLocalRcpEndpoint & " to BQA[" & sBqaIndex & "]@" & sIpAddress & ":" & sTcpPort
         LogMgr.LogMsg(Me, sMsg, 1)
         sParaLst = New List(Of String)
@@ -109,7 +109,7 @@ Public Class cRcpClntBqaBase
             If Tcp IsNot Nothing Then
                 addr = "Connection index: " & Tcp.index & vbCr
             End If
-            RalvibexVb_Msg(Me, MSGLEVEL.MSG8_WARN, Me.GetType.ToString, ex.ToString, "?", Nothing, "Remote endpoint: " & RemoteRcpEndpointDescription & vbCr & addr & "Received RCP line: " & RalvibexVb_Escaping(sLine), "", MSG_ACCEPTSTAT.MAS_NONE, True, True)
+            AccVb_Msg(Me, MSGLEVEL.MSG8_WARN, Me.GetType.ToString, ex.ToString, "?", Nothing, "Remote endpoint: " & RemoteRcpEndpointDescription & vbCr & addr & "Received RCP line: " & AccVb_Escaping(sLine), "", MSG_ACCEPTSTAT.MAS_NONE, True, True)
         End Try
         ' This runs on both paths, because the Catch does not rethrow.
         Call cObjectMgr.DisposeObj(oRcpLine)
@@ -132,7 +132,7 @@ Public Class cRcpClntBqaBase
         SetStatus(eRcpStat.RS_IDLE)
         RaiseEvent evDisconnected()
         ' Losing the connection for any reason terminates the process.
-        RalvibexVb_Terminate("BQA_RCP Disconnected cause " & eReason.ToString & ": " & sReason)
+        AccVb_Terminate("BQA_RCP Disconnected cause " & eReason.ToString & ": " & sReason)
     End Sub
 
 
@@ -146,7 +146,7 @@ Public Class cRcpClntBqaBase
         ' Only after cmd=end does a disconnect end the process. Otherwise the state becomes
         ' RS_DISCONNECTED.
         If m_eRcpStat = eRcpStat.RS_END Then
-            RalvibexVb_Terminate("Kommando End empfangen")
+            AccVb_Terminate("Kommando End empfangen")
         Else
             SetStatus(eRcpStat.RS_DISCONNECTED)
         End If
@@ -154,7 +154,7 @@ Public Class cRcpClntBqaBase
 
     Private Sub ErrorHandler(ByVal sModule As String, ByVal sMsg As String)
         LogMgr.LogMsg(Me, p_sLocalRcpEndpoint & ".OnErr: Status=" & GetStatus(-1) & ", Module=" & sModule & ", Msg=" & sMsg, 3)
-        RalvibexVb_Msg(Me, MSGLEVEL.MSG8_WARN, "VI_RCP", sMsg, "", Nothing, "", "", MSG_ACCEPTSTAT.MAS_NONE, True, True)
+        AccVb_Msg(Me, MSGLEVEL.MSG8_WARN, "VI_RCP", sMsg, "", Nothing, "", "", MSG_ACCEPTSTAT.MAS_NONE, True, True)
         Call Disconnect()
     End Sub
 

@@ -2,8 +2,8 @@ Option Strict Off
 Option Explicit On
 
 Imports TelveRen
-Imports RalvibexVbLib
-Imports RalvibexVbLib.RalvibexVbLib
+Imports AccVbLib
+Imports AccVbLib.AccVbLib
 
 ''' <summary>
 ''' Klasse cRcpClntEitp, implementiert die Client-Seite von EITP.
@@ -146,7 +146,7 @@ Public Class cRcpClntEitp
             sSo = oStrLst.GetValue("so")
             sBq = oStrLst.GetValue("bq")
             sTc = oStrLst.GetValue("time")
-            eVideoWinTyp = RalvibexVb_String2Int32(oStrLst.GetValue("type"))
+            eVideoWinTyp = AccVb_String2Int32(oStrLst.GetValue("type"))
 
             sChkID = sSo & ":" & sBq & ":" & sTc & "->" & eVideoWinTyp
             If sChkID = m_sSentImg Then
@@ -187,7 +187,7 @@ Public Class cRcpClntEitp
             sModule = sModule & ": "
         End If
         LogMgr.LogMsg(Me, Me.GetType().ToString & " with protocol " & p_sRcpName & " connected to " & RemoteRcpEndpointDescription & " receives TcpError: Status=" & GetStatus(-1) & ", Msg=" & sModule & sMsg, 3)
-        Call RalvibexVb_Msg(Me, MSGLEVEL.MSG8_WARN, MultiLang_Row(1290, "Protokoll-Modul") & " " & p_sLocalRcpEndpoint, sModule & sMsg, "", Nothing, "", "RcpErrClntEitp", MSG_ACCEPTSTAT.MAS_NONE, True, True)
+        Call AccVb_Msg(Me, MSGLEVEL.MSG8_WARN, MultiLang_Row(1290, "Protokoll-Modul") & " " & p_sLocalRcpEndpoint, sModule & sMsg, "", Nothing, "", "RcpErrClntEitp", MSG_ACCEPTSTAT.MAS_NONE, True, True)
         RaiseEvent evError(sModule & sMsg)
     End Sub
 

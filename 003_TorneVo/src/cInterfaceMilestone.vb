@@ -169,7 +169,7 @@ Public Class cInterfaceMilestone
                 m_MSINOUTList.Add(IOComp(0), IOItem)
             Catch ex As Exception
                 'Es ist wahrscheinlich ein Eintrag mit gleichen Namen für Eingang/Ausgang in der Kameraconfig vorhanden
-                RalvibexVbLib.RalvibexVbLib.LogMgr.LogMsg(Me, "Fehler beim hinzufügen eines Eintrags (Ein-,Ausgang) in der IO Liste " & ex.Message, 5)
+                AccVbLib.AccVbLib.LogMgr.LogMsg(Me, "Fehler beim hinzufügen eines Eintrags (Ein-,Ausgang) in der IO Liste " & ex.Message, 5)
                 RaiseEvent evNewStatus("msg=Fehler beim hinzufügen eines Eintrags (Ein-,Ausgang) in der IO Liste " & ex.Message)
                 RaiseEvent evNewStatus("dss=Fehler")
             End Try
@@ -243,7 +243,7 @@ Public Class cInterfaceMilestone
         End If
 
         RaiseEvent evNewStatus("connected")
-        RalvibexVbLib.RalvibexVbLib.LogMgr.LogMsg(Me, "Login to Milestone VMS successfull", 5)
+        AccVbLib.AccVbLib.LogMgr.LogMsg(Me, "Login to Milestone VMS successfull", 5)
         'Alle Speicherorte samt Unterpunkte aus dem MS VMS auslesen und
         VideoOS.Platform.SDK.Environment.LoadConfiguration(m_Uri)
         ' GetCamNames also returns non-camera parent items, so only entries whose runtime type is
@@ -284,7 +284,7 @@ Public Class cInterfaceMilestone
             eventObject = message.Data
             For Each _ev In eventObject
                 Dim msg As String = "Event header type: '" & _ev.EventHeader.Type & "' event header message: '" & _ev.EventHeader.Message & "' event header timestamp: '" & _ev.EventHeader.Timestamp & "' event header source name: '" & _ev.EventHeader.Source.Name & "'"
-                RalvibexVbLib.RalvibexVbLib.LogMgr.LogMsg(Me, msg, 5)
+                AccVbLib.AccVbLib.LogMgr.LogMsg(Me, msg, 5)
                 If _ev.EventHeader.Message.Contains("Output Activated") Or _ev.EventHeader.Message.Contains("Input Activated") Or _ev.EventHeader.Message.Contains("Output Deactivated") Or _ev.EventHeader.Message.Contains("Input Deactivated") Then
                     StoreIOState(_ev)
                 End If
@@ -433,11 +433,11 @@ Public Class cInterfaceMilestone
 
         'Fehler ??
         If IsNothing(ev.Exception) = False Then
-            RalvibexVbLib.RalvibexVbLib.LogMgr.LogMsg(Me, "m_MSLive_LiveContentEvent Live Bild empfangen Exception ist aufgetreten: " & ev.Exception.Message.ToString, 5)
+            AccVbLib.AccVbLib.LogMgr.LogMsg(Me, "m_MSLive_LiveContentEvent Live Bild empfangen Exception ist aufgetreten: " & ev.Exception.Message.ToString, 5)
 
             Return
         End If
-        sTc = RalvibexVbLib.DateAndTimeLib.DAT_GetCurrentTimeInCanonicFormat
+        sTc = AccVbLib.DateAndTimeLib.DAT_GetCurrentTimeInCanonicFormat
         sBz = DateTime.Now.ToString & "." & DateTime.Now.Millisecond.ToString
         bSuccess = False
 
@@ -657,7 +657,7 @@ Public Class cInterfaceMilestone
                 End If
                 Return
             End If
-            RalvibexVbLib.RalvibexVbLib.LogMgr.LogMsg(Me, "Configuration error for Output, IO in Milestone VMS not active?", 3)
+            AccVbLib.AccVbLib.LogMgr.LogMsg(Me, "Configuration error for Output, IO in Milestone VMS not active?", 3)
             RaiseEvent evNewStatus("msg=Konfigurations Fehler bei einem Eintrags (Ein-,Ausgang) in der IO Liste Key: " & strIOName & " IO nicht im Milestone VMS aktiv?")
             RaiseEvent evNewStatus("dss=Fehler")
             Return

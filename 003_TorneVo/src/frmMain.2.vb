@@ -1,7 +1,7 @@
 Imports TelveRen.TcpMgr
-Imports RalvibexVbLib
-Imports RalvibexVbLib.RalvibexVbLib
-Imports RalvibexVbLib.DateAndTimeLib
+Imports AccVbLib
+Imports AccVbLib.AccVbLib
+Imports AccVbLib.DateAndTimeLib
 Imports LorvoRia
 Imports VideoOS.Platform
 Imports VideoOS.Platform.Client
@@ -85,7 +85,7 @@ Partial Class frmMain
                 cbConnect.PerformClick()
 
             Case "logout"
-                RalvibexVb_Terminate("logout received via BQA_RCP")
+                AccVb_Terminate("logout received via BQA_RCP")
 
             Case "listening on"
                 cbAudioListeningOn.PerformClick()
@@ -227,7 +227,7 @@ Partial Class frmMain
         ElseIf (InStr(sUrl, "GetHistImg") <> 0) Then
             ' Character 11 is a separator; the 17 characters from position 12 are read as a
             ' canonic timestamp and converted to local time before comparing with the picker.
-            tHistorical = RalvibexVbLib.DateAndTimeLib.DAT_CanonicFormatToDateTime(Mid(sUrl, 12, 17)).ToLocalTime
+            tHistorical = AccVbLib.DateAndTimeLib.DAT_CanonicFormatToDateTime(Mid(sUrl, 12, 17)).ToLocalTime
             ' Assigning a DateTimePicker value outside MinDate or MaxDate throws, so out-of-range
             ' requests are answered with a status message instead.
             If tHistorical <= dtpHistorical.MaxDate AndAlso tHistorical >= dtpHistorical.MinDate Then

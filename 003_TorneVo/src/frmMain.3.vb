@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.IO
 Imports System.Windows.Forms
-Imports RalvibexVbLib
+Imports AccVbLib
 
 Partial Friend Class frmMain
     Inherits LorvoRia.cMainBqaClnt
@@ -44,19 +44,19 @@ Partial Friend Class frmMain
         DisablePanelsAndControls()
         ttp.SetToolTip(btnSetPreset, "Aktiviere Preset")
 
-        m_sSo = RalvibexVbLib.RalvibexVb_CmdLineArgs.GetValue("so", "")
-        m_sBq = RalvibexVbLib.RalvibexVb_CmdLineArgs.GetValue("bq", "")
-        chbShowVideo.Checked = RalvibexVb_String2Boolean(RalvibexVbLib.RalvibexVb_CmdLineArgs.GetValue("showvideo", ""))
+        m_sSo = AccVbLib.AccVb_CmdLineArgs.GetValue("so", "")
+        m_sBq = AccVbLib.AccVb_CmdLineArgs.GetValue("bq", "")
+        chbShowVideo.Checked = AccVb_String2Boolean(AccVbLib.AccVb_CmdLineArgs.GetValue("showvideo", ""))
 
-        tbBqIpa.Text = RalvibexVbLib.RalvibexVb_CmdLineArgs.GetValue("bqipa", "")
-        tbBqUsr.Text = RalvibexVbLib.RalvibexVb_CmdLineArgs.GetValue("bqusr", "")
-        tbBqPwd.Text = RalvibexVbLib.RalvibexVb_CmdLineArgs.GetValue("bqpwd", "")
-        tbIOAdressList.Text = RalvibexVbLib.RalvibexVb_CmdLineArgs.GetValue("ioaddresslist", "")
+        tbBqIpa.Text = AccVbLib.AccVb_CmdLineArgs.GetValue("bqipa", "")
+        tbBqUsr.Text = AccVbLib.AccVb_CmdLineArgs.GetValue("bqusr", "")
+        tbBqPwd.Text = AccVbLib.AccVb_CmdLineArgs.GetValue("bqpwd", "")
+        tbIOAdressList.Text = AccVbLib.AccVb_CmdLineArgs.GetValue("ioaddresslist", "")
 
         Try
             ' With Option Strict Off the string is converted to Integer. An empty, non-numeric or
             ' out-of-range value throws, and the Catch falls back to the first entry.
-            ComboAuthType.SelectedIndex = RalvibexVbLib.RalvibexVb_CmdLineArgs.GetValue("atv", "")
+            ComboAuthType.SelectedIndex = AccVbLib.AccVb_CmdLineArgs.GetValue("atv", "")
         Catch ex As Exception
             ComboAuthType.SelectedIndex = 0
         End Try
@@ -65,7 +65,7 @@ Partial Friend Class frmMain
 
         ' Len is converted to Boolean, so auto connect needs the flag and also a non-empty server
         ' address.
-        If RalvibexVbLib.RalvibexVb_String2Boolean(RalvibexVbLib.RalvibexVb_CmdLineArgs.GetValue("autoconnect", "")) AndAlso Len(tbBqIpa.Text) Then
+        If AccVbLib.AccVb_String2Boolean(AccVbLib.AccVb_CmdLineArgs.GetValue("autoconnect", "")) AndAlso Len(tbBqIpa.Text) Then
             timAutoConnect.Start()
         End If
 
@@ -77,7 +77,7 @@ Partial Friend Class frmMain
         ' The old viewer is torn down first. Errors are swallowed so a failing Disconnect cannot
         ' stop a new viewer from being built.
         If m_ImageViewer IsNot Nothing Then
-            RalvibexVbLib.LogMgr.LogMsg(Me, "ImageViewer Control Verbindung wird abgebaut", 2)
+            AccVbLib.LogMgr.LogMsg(Me, "ImageViewer Control Verbindung wird abgebaut", 2)
             Try
                 m_ImageViewer.Disconnect()
                 panelPlayback.Controls.Clear()
@@ -115,7 +115,7 @@ Partial Friend Class frmMain
         ' All properties are set before Initialize, and Connect comes last.
         m_ImageViewer.Initialize()
 
-        RalvibexVbLib.LogMgr.LogMsg(Me, "ImageViewer Control Verbindung wird aufgebaut", 2)
+        AccVbLib.LogMgr.LogMsg(Me, "ImageViewer Control Verbindung wird aufgebaut", 2)
         m_ImageViewer.Connect()
     End Sub
 
@@ -132,7 +132,7 @@ Partial Friend Class frmMain
         m_oMSClient.Login(tbBqIpa.Text, tbBqUsr.Text, tbBqPwd.Text, ComboAuthType.SelectedIndex)
         ' Reads the command-line value again, not tbIOAdressList, so edits to that text box do not
         ' reach the I/O list.
-        m_oMSClient.FillIOList(RalvibexVbLib.RalvibexVb_CmdLineArgs.GetValue("ioaddresslist", "").ToString)
+        m_oMSClient.FillIOList(AccVbLib.AccVb_CmdLineArgs.GetValue("ioaddresslist", "").ToString)
         ' Slots 0 to 8 are reset to -1, so m_OUT_State needs at least nine entries. The next
         ' output click then always starts with "close".
         m_OUT_State(0) = -1
@@ -388,7 +388,7 @@ Partial Friend Class frmMain
                     End If
 
                 Catch ex As Exception
-                    RalvibexVbLib.LogMgr.LogMsg(Me, "############################## Exception ex: " & ex.Message & " beim senden per SendImg() ist aufgetreten", 3)
+                    AccVbLib.LogMgr.LogMsg(Me, "############################## Exception ex: " & ex.Message & " beim senden per SendImg() ist aufgetreten", 3)
                 End Try
 
                 ' Resolution and compression are only refreshed while a frame send is pending, not

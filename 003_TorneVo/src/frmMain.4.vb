@@ -9,7 +9,7 @@ Imports System.IO
 
 Imports LorvoRia
 Imports LorvoRia.LorvoRiaGlobal
-Imports RalvibexVbLib
+Imports AccVbLib
 Imports TelveRen
 Imports System.Runtime.InteropServices
 
@@ -42,12 +42,12 @@ Partial Friend Class frmMain
     End Sub
 
     Private Sub btnTCP_Click(sender As Object, e As EventArgs) Handles btnTCP.Click
-        Call RalvibexVb_Display(CType(TcpMgr, Form), True, -30, -80, False)
+        Call AccVb_Display(CType(TcpMgr, Form), True, -30, -80, False)
 
     End Sub
 
     Private Sub btnLOG_Click(sender As Object, e As EventArgs) Handles btnLOG.Click
-        Call RalvibexVb_Display(CType(a.LogView, Form), True, -30, -80, False)
+        Call AccVb_Display(CType(a.LogView, Form), True, -30, -80, False)
     End Sub
 
     Private Sub GetDoState(OutputNbr As Int32)

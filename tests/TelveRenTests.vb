@@ -1,0 +1,69 @@
+Imports TelveRen
+Imports Xunit
+
+Public Class TelveRenTests
+    Private Shared Function Connect(sPwd As String, Optional bEncrypt As Boolean = False, Optional iPort As Integer = 0) As TestClnt
+        Dim iListenPort As Integer = TcpFixture.Port
+        If iPort = 0 Then iPort = iListenPort
+        Return Ui.Run(Function()
+                          Dim c As New TestClnt
+                          c.RcpConnect("127.0.0.1", "", iPort.ToString, sPwd, Nothing, 30, bEncrypt)
+                          Return c
+                      End Function)
+    End Function
+
+    <Fact>
+    Public Sub RcpClientLogsInWithPasswordAnswersAliveAndLogsOut()
+        Dim c As TestClnt = Connect("secret")
+        Assert.True(Ui.WaitFor(Function() c.RcpGetConStat = cRcpClntNplBase.CONSTAT.CONSTAT_AUTHVALID))
+        Assert.True(Ui.WaitFor(Function() c.AliveOk > 0, 5000))
+        Ui.Run(Sub() c.RcpLogout())
+        Assert.True(Ui.WaitFor(Function() c.RcpGetConStat = cRcpClntNplBase.CONSTAT.CONSTAT_CLOSED))
+        Assert.Empty(c.Errors)
+    End Sub
+
+    <Fact>
+    Public Sub RcpLoginWorksEncrypted()
+        Dim c As TestClnt = Connect("secret", True)
+        Assert.True(Ui.WaitFor(Function() c.RcpGetConStat = cRcpClntNplBase.CONSTAT.CONSTAT_AUTHVALID))
+        Assert.True(Ui.Run(Function() c.IsEncrypted))
+        Assert.True(Ui.WaitFor(Function() c.AliveOk > 0, 5000))
+    End Sub
+
+    <Fact>
+    Public Sub RcpWrongPasswordEndsInAuthFailed()
+        Dim c As TestClnt = Connect("wrong")
+        Assert.True(Ui.WaitFor(Function() c.RcpGetConStat = cRcpClntNplBase.CONSTAT.CONSTAT_CLOSED))
+        Assert.Contains(c.Errors, Function(s) s.StartsWith("Authentifizierung"))
+    End Sub
+
+    <Fact>
+    Public Sub RcpRefusedConnectionRaisesError()
+        Dim c As TestClnt = Connect("secret", iPort:=Ui.FreePort)
+        Assert.True(Ui.WaitFor(Function() c.Errors.Count > 0))
+        Assert.Equal(cRcpClntNplBase.CONSTAT.CONSTAT_CLOSED, Ui.Run(Function() c.RcpGetConStat))
+    End Sub
+
+    <Fact>
+    Public Sub ListenTimeoutClosesSilentConnection()
+        TcpFixture.Port()
+        Dim iPort As Integer = Ui.FreePort
+        Ui.Run(Sub() TcpMgr.Listen(iPort.ToString, "127.0.0.1", True, 1))
+        Using cl As New Net.Sockets.TcpClient("127.0.0.1", iPort)
+            cl.ReceiveTimeout = 6000
+            Assert.Equal(0, cl.GetStream.Read(New Byte(9) {}, 0, 10))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ParseIpPortAcceptsOnlyPortNumbers()
+        Dim sErr As String = Nothing
+        Assert.Equal(8080US, ParseIpPort(" 8080 ", sErr))
+        Assert.Null(sErr)
+        For Each s As String In {"0", "65536", "abc", "1e20"}
+            sErr = Nothing
+            Assert.Equal(0US, ParseIpPort(s, sErr))
+            Assert.NotNull(sErr)
+        Next
+    End Sub
+End Class

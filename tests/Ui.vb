@@ -1,0 +1,52 @@
+Imports System.Threading
+
+''' <summary>
+''' Runs the code under test on one UI thread with a message loop, as the program does; the test
+''' thread only waits.
+''' </summary>
+Public Module Ui
+    Private s_ctl As Control
+
+    Sub New()
+        Dim ready As New ManualResetEvent(False)
+        Dim holder(0) As Control
+        Dim t As New Thread(Sub()
+                                holder(0) = New Control()
+                                Dim h As IntPtr = holder(0).Handle
+                                ready.Set()
+                                Application.Run()
+                            End Sub)
+        t.SetApartmentState(ApartmentState.STA)
+        t.IsBackground = True
+        t.Start()
+        ready.WaitOne()
+        s_ctl = holder(0)
+        AccVbLib.AccVbLib.AccVb_SilentMode = True
+    End Sub
+
+    Public Function Run(Of T)(f As Func(Of T)) As T
+        Return CType(s_ctl.Invoke(f), T)
+    End Function
+
+    Public Sub Run(a As Action)
+        s_ctl.Invoke(a)
+    End Sub
+
+    ''' <summary>Polls the condition on the UI thread until it holds or the time is up.</summary>
+    Public Function WaitFor(cond As Func(Of Boolean), Optional iMs As Integer = 10000) As Boolean
+        Dim sw As Stopwatch = Stopwatch.StartNew
+        Do
+            If Run(cond) Then Return True
+            If sw.ElapsedMilliseconds > iMs Then Return False
+            Thread.Sleep(50)
+        Loop
+    End Function
+
+    ''' <summary>A free TCP port on 127.0.0.1.</summary>
+    Public Function FreePort() As Integer
+        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        l.Start()
+        FreePort = CType(l.LocalEndpoint, Net.IPEndPoint).Port
+        l.Stop()
+    End Function
+End Module
