@@ -32,6 +32,11 @@ Public Module Ui
         s_ctl.Invoke(a)
     End Sub
 
+    ''' <summary>Starts the code on the UI thread without waiting for it (e.g. for a modal dialog).</summary>
+    Public Sub Post(a As Action)
+        s_ctl.BeginInvoke(a)
+    End Sub
+
     ''' <summary>Polls the condition on the UI thread until it holds or the time is up.</summary>
     Public Function WaitFor(cond As Func(Of Boolean), Optional iMs As Integer = 10000) As Boolean
         Dim sw As Stopwatch = Stopwatch.StartNew

@@ -4,7 +4,7 @@ Public Module TelveRenGlobal
 #Region "Publized form instances"
 	Public TcpMgr As New frmTcpMgr
 	Public NetworkAdaptors As New frmNetworkAdaptors
-	Public HostTab As New frmHostTabBase
+	Public HostTab As New frmHostTab
 #End Region
 	Friend f_ml As cMultiLang
 

@@ -143,7 +143,7 @@ Public Class cClntHttp
 		Dim oSettings = miSettings.InvokeMember("Section", BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.GetProperty, Nothing, Nothing, Nothing)
 
 		Dim fiUnsafeHeaderParsingSetting As FieldInfo = miSettings.GetField("useUnsafeHeaderParsing", BindingFlags.NonPublic Or BindingFlags.Instance)
-		fiUnsafeHeaderParsingSetting.SetValue(oSettings, True)
+		fiUnsafeHeaderParsingSetting?.SetValue(oSettings, True) ' Mono's settings have no such field
 	End Sub
 
 	'callback for get requeststream thread

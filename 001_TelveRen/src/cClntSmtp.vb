@@ -309,6 +309,10 @@ Public Class cClntSmtp
         SendEmail("SMTP Test Mail", "SMTP Test Mail", , , , , True)
   End Sub
 
+  Private Sub cbSendEmail_Click(eventSender As System.Object, eventArgs As System.EventArgs) Handles cbSendEmail.Click
+        SendEmail("SMTP Test Mail", "SMTP Test Mail")
+  End Sub
+
   Private Sub chbSmtpTLS_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles chbSmtpTLS.MouseUp
         If chbSmtpTLS.Checked Then
             NudSmtpPort.Value = cnstStartTlsPort
