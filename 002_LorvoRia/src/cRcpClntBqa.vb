@@ -17,6 +17,10 @@ Public Class cRcpClntBqa
     Public Event evBqaClntCmd(ByVal lIdx As Integer, ByVal sCmd As String)
     Public Event evBqaClntUrl(ByVal lIdx As Integer, ByVal sUrl As String)
 
+    Public Sub New(sLocalRcpEndpoint As String, sMyLoginName As String)
+        MyBase.New(sLocalRcpEndpoint, sMyLoginName)
+    End Sub
+
     Private Sub Me_evDispose() Handles Me.evDispose
         RemoveHandler evCmdReceived, AddressOf EventhandlerCmdReceived
     End Sub
@@ -28,7 +32,7 @@ Public Class cRcpClntBqa
     ''' <summary>
     ''' Rückgabekanal vom BQA: empfangene VBR-Kommandos und URLs als Ereignisse weiterreichen
     ''' </summary>
-    Private Sub EventhandlerCmdReceived(ByVal oRcpLine As cStringList)
+    Private Sub EventhandlerCmdReceived(ByVal oRcpLine As cStringList) Handles MyBase.evCmdReceived
         Dim lIdx As Integer
 
         ' A line with a zero or missing idx is treated as index 1.

@@ -17,6 +17,12 @@ Public Class cRcpClntBqaBase
     Private m_iMyStatusIdx As Integer
     Private m_sRcpPwd As String
 
+    Public Sub New(sLocalRcpEndpoint As String, sMyLoginName As String)
+        MyBase.New(sLocalRcpEndpoint, cnstRcpName, sMyLoginName, RCPKEY, MINVER_BQA_RCP)
+        m_iMyStatusIdx = p_losStatus.Count
+        p_losStatus.Add("")
+    End Sub
+
     Protected Event evCmdReceived(ByVal oRcpLine As cStringList)
     Protected Event evError(ByVal sMsg As String)
     Protected Event evDisconnected()

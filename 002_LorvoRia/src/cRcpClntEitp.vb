@@ -14,7 +14,7 @@ Imports AccVbLib.AccVbLib
 ''' <remarks>
 ''' 15.01.09 Aus Leistungsgründen IP-Logging abgeschaltet
 ''' </remarks>
-<System.Obsolete("use cRcpClntEiptp2 instead")>
+<System.Obsolete("use EitpImageClient instead")>
 Public Class cRcpClntEitp
     Inherits cRcpBase
     Private Const cnstLocalEndpoint As String = "EBÜS ImageTransfer Client"
@@ -28,6 +28,12 @@ Public Class cRcpClntEitp
     Private m_sBuf As String
     Private m_sSentImg As String
     Private m_lImgCtrSent As Integer
+
+    Public Sub New()
+        MyBase.New(cnstLocalEndpoint, cnstRcpName)
+        m_iMyStatusIdx = p_losStatus.Count
+        p_losStatus.Add("disconnected")
+    End Sub
 
     Public Event evConnected()
     Public Event evImgSent(ByVal sSo As String, ByVal sBq As String, ByVal sTc As String, ByVal eType As VIDEOWINTYP)

@@ -441,7 +441,7 @@ Public Class cInterfaceMilestone
         sBz = DateTime.Now.ToString & "." & DateTime.Now.Millisecond.ToString
         bSuccess = False
 
-        RaiseEvent evNewImg(sTc, m_MSLive.Width, m_MSLive.Height, LorvoRia.LorvoRiaGlobal.VIDEOWINTYP.STATION_LIVE, ev.LiveContent.Content, bSuccess)
+        RaiseEvent evNewImg(sTc, m_MSLive.Width, m_MSLive.Height, LorvoRia.LorvoRiaGlobal.VIDEOWINTYP.VWT_LIVE, ev.LiveContent.Content, bSuccess)
 
     End Sub
 

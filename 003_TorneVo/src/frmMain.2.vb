@@ -14,7 +14,7 @@ Partial Class frmMain
 
     Public Shared a As New LorvoRia.cAppBqaClient("Milestone", True, False)
 
-    Private Shared sh_oRcpClntEitp As New LorvoRia.cRcpClntEitp2
+    Private Shared sh_oRcpClntEitp As New LorvoRia.EitpImageClient
 
     Private m_PlaybackUserControl As New PlaybackUserControl
 

@@ -377,9 +377,9 @@ Partial Friend Class frmMain
             If m_bSendFrame Then
 
                 Try
-                    ' The frame always goes out typed as vwtCurrent, whatever eType was raised
+                    ' The frame always goes out typed as VWT_LIVE, whatever eType was raised
                     ' with.
-                    SendImg(sTc, w, h, LorvoRia.LorvoRiaGlobal.VIDEOWINTYP.vwtCurrent, abImg, bSuccess)
+                    SendImg(sTc, w, h, LorvoRia.LorvoRiaGlobal.VIDEOWINTYP.VWT_LIVE, abImg, bSuccess)
 
                     If bSuccess Then
                         ' The flag is cleared only after a successful send, so each later frame

@@ -313,7 +313,7 @@ Partial Friend Class frmMain
                     ' The timestamp is the recorded time carried by the event, not the time of
                     ' sending.
                     sDate = DateAndTimeLib.DAT_DateTimeToCanonicFormat(e.DateTime)
-                    Call SendImg(sDate, m_Bitmap.Width, m_Bitmap.Height, VIDEOWINTYP.RGB24, abFrame, bRes)
+                    Call SendImg(sDate, m_Bitmap.Width, m_Bitmap.Height, VIDEOWINTYP.VWT_HIST, abFrame, bRes)
 
                     LogMgr.LogMsg(Me, "Playback Bild an EBÜS mit Timestamp: " & sDate.ToString & " SendImg Result: " & bRes.ToString, 2)
                     LogMgr.LogMsg(Me, "Slider in EBÜS setzen mit Timestamp: " & sDate.ToString, 2)

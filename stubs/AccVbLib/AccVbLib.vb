@@ -303,8 +303,4 @@ Public Module AccVbLib
         Return m_mlApp.GetRow(iId, sDefault)
     End Function
 
-    Sub New()
-        AddHandler Application.ApplicationExit, Sub() m_eAppStatus = APPSTATUS.AS_Closing
-    End Sub
-
 End Module

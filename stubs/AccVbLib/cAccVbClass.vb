@@ -45,6 +45,10 @@ Public Class AccVbForm
     Public Event evLogin(ByRef sUsrName As String)
     Public Event evLogout(ByRef sUsrName As String)
 
+    Shared Sub New()
+        AddHandler Application.ApplicationExit, Sub() AccVb_AppStatus = APPSTATUS.AS_Closing
+    End Sub
+
     Public Sub New()
         AddHandler AccVbLib.evLanguage, AddressOf LanguageHandler
     End Sub
