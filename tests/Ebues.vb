@@ -27,16 +27,30 @@ Public Class Ebues
         m_p.StandardInput.Flush()
     End Sub
 
-    ''' <summary>Waits until the stand-in printed a line holding s.</summary>
-    Public Function WaitOutput(s As String, Optional iMs As Integer = 10000) As Boolean
+    ''' <summary>The number of lines printed so far, to wait for lines printed after it.</summary>
+    Public Function Mark() As Integer
+        SyncLock m_lsOut
+            Return m_lsOut.Count
+        End SyncLock
+    End Function
+
+    ''' <summary>Waits until the stand-in printed a line holding s (from line iFrom on).</summary>
+    Public Function WaitOutput(s As String, Optional iMs As Integer = 10000, Optional iFrom As Integer = 0, Optional bWholeEnd As Boolean = False) As Boolean
         Dim sw As Stopwatch = Stopwatch.StartNew
         Do
             SyncLock m_lsOut
-                If m_lsOut.Any(Function(l) l.Contains(s)) Then Return True
+                If m_lsOut.Skip(iFrom).Any(Function(l) If(bWholeEnd, l.EndsWith(s), l.Contains(s))) Then Return True
             End SyncLock
             If sw.ElapsedMilliseconds > iMs Then Return False
             Thread.Sleep(50)
         Loop
+    End Function
+
+    ''' <summary>The lines printed from line iFrom on that hold s.</summary>
+    Public Function Lines(s As String, Optional iFrom As Integer = 0) As String()
+        SyncLock m_lsOut
+            Return m_lsOut.Skip(iFrom).Where(Function(l) l.Contains(s)).ToArray
+        End SyncLock
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

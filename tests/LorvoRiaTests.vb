@@ -3,15 +3,11 @@ Imports LorvoRia
 Imports Xunit
 
 Public Class LorvoRiaTests
-    Private ReadOnly m_lsTerm As New List(Of String)
+    Private ReadOnly m_lsTerm As List(Of String) = Ui.Terminated
 
     Public Sub New()
         TcpFixture.Port()
-        AccVbLib.AccVbLib.AccVb_AppStatus = AccVbLib.AccVbLib.APPSTATUS.AS_Working
-        AccVbLib.AccVbLib.AccVb_TerminateHandler = Sub(s)
-                                                       m_lsTerm.Add(s)
-                                                       AccVbLib.AccVbLib.AccVb_AppStatus = AccVbLib.AccVbLib.APPSTATUS.AS_Working
-                                                   End Sub
+        Ui.HookTerminate()
     End Sub
 
     Private Shared Function ConnectBqa(eb As Ebues, sPwd As String, sBqa As String, Optional lsUrl As List(Of String) = Nothing) As cRcpClntBqa
@@ -136,7 +132,7 @@ Public Class LorvoRiaTests
             Assert.True(IO.File.Exists(IO.Path.Combine(eb.OutDir, "S1_B1_20261215120000000_1.jpg")))
             eb.Type("end")
             Assert.True(Ui.WaitFor(Function() f.Terminated))
-            AccVbLib.AccVbLib.AccVb_AppStatus = AccVbLib.AccVbLib.APPSTATUS.AS_Working
+            Ui.HookTerminate()
         End Using
     End Sub
 End Class

@@ -51,7 +51,7 @@ Public Module TcpFixture
         If s_iPort = 0 Then
             s_iPort = Ui.FreePort
             Ui.Run(Sub()
-                       TcpMgr.Init(Nothing, 20)
+                       TcpMgr.Init(Nothing, 50)
                        AddHandler TcpMgr.evAddRcpModules, Sub(lst As List(Of IRcp))
                                                                   lst.Add(New TestSvr)
                                                                   lst.Add(If(HttpRoot Is Nothing, New cRcpSvrHttp(), New cRcpSvrHttp(HttpRoot)))

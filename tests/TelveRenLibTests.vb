@@ -224,7 +224,7 @@ Public Class TelveRenLibTests
     Public Sub TcpWindowShowsOneRowPerSlot()
         TcpFixture.Port()
         Ui.Run(Sub()
-                   Assert.Equal(20, TcpMgr.TcpList.Count)
+                   Assert.Equal(50, TcpMgr.TcpList.Count)
                    Assert.All(TcpMgr.TcpList, Sub(t) Assert.True(TcpMgr.Controls.Contains(t)))
                    Assert.Contains(TcpMgr.TcpList, Function(t) t.Status.Contains("Listening..."))
                End Sub)

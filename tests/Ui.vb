@@ -21,7 +21,23 @@ Public Module Ui
         t.Start()
         ready.WaitOne()
         s_ctl = holder(0)
+        ' The message loop is ended before the test domain unloads, which cannot abort it while it waits for X.
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() s_ctl.Invoke(New Action(AddressOf Application.ExitThread))
         AccVbLib.AccVbLib.AccVb_SilentMode = True
+        HookTerminate()
+    End Sub
+
+    ''' <summary>The reasons AccVb_Terminate was called with, since the last HookTerminate.</summary>
+    Public ReadOnly Terminated As New List(Of String)
+
+    ''' <summary>Keeps the test process alive when the code under test ends the program, and records it; the program works on.</summary>
+    Public Sub HookTerminate()
+        Terminated.Clear()
+        AccVbLib.AccVbLib.AccVb_AppStatus = AccVbLib.AccVbLib.APPSTATUS.AS_Working
+        AccVbLib.AccVbLib.AccVb_TerminateHandler = Sub(s)
+                                                       Terminated.Add(s)
+                                                       AccVbLib.AccVbLib.AccVb_AppStatus = AccVbLib.AccVbLib.APPSTATUS.AS_Working
+                                                   End Sub
     End Sub
 
     Public Function Run(Of T)(f As Func(Of T)) As T

@@ -133,18 +133,19 @@ Partial Class frmMain
                 End If
 
 
-            ' Resolution levels 1, 2 and 3 map to compression 75, 50 and 25.
+            ' Resolution levels 1, 2 and 3 map to compression 75, 50 and 25. The handler is called
+            ' directly, as PerformClick does nothing while the PTZ tab holding the button is hidden.
             Case "select res 1"
                 txtNewCompression.Text = "75"
-                btnSetCompression.PerformClick()
+                btnSetCompression_Click(Nothing, Nothing)
 
             Case "select res 2"
                 txtNewCompression.Text = "50"
-                btnSetCompression.PerformClick()
+                btnSetCompression_Click(Nothing, Nothing)
 
             Case "select res 3"
                 txtNewCompression.Text = "25"
-                btnSetCompression.PerformClick()
+                btnSetCompression_Click(Nothing, Nothing)
 
             Case "get presetcount"
                 SendStatus("presetcount = " & m_oMSClient.PresetList.Count.ToString())

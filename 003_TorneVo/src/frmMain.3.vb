@@ -448,7 +448,7 @@ Partial Friend Class frmMain
 
     End Sub
 
-    Private Sub btnStartMove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnStartMove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStartMove.Click
         Dim dPanValue As Double
         Dim dPanSpeed As Double
         Dim dTiltValue As Double
@@ -667,7 +667,7 @@ Partial Friend Class frmMain
 
     End Sub
 
-    Private Sub btnStopMove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnStopMove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStopMove.Click
         m_oMSClient.StopCamMove(cmbBqCams.SelectedItem)
     End Sub
 

@@ -70,8 +70,9 @@ Public Class AccVbForm
         MyBase.OnFormClosing(e)
     End Sub
 
+    ''' <summary>evDispose is raised for Dispose, not for the finalizer (whose objects may be gone already).</summary>
     Protected Overrides Sub Dispose(disposing As Boolean)
-        If Not IsDisposed Then
+        If disposing AndAlso Not IsDisposed Then
             RemoveHandler AccVbLib.evLanguage, AddressOf LanguageHandler
             TimerMgr.Unsubscribe(Me, frmTimerMgr.TIMER_TYPE.TT_ALL)
             RaiseEvent evDispose(disposing)
@@ -95,7 +96,7 @@ Public Class AccVbUserControl
     Public Event evTimer(ByRef eTimerType As frmTimerMgr.TIMER_TYPE, ByRef dblTimerValue As Double)
 
     Protected Overrides Sub Dispose(disposing As Boolean)
-        If Not IsDisposed Then
+        If disposing AndAlso Not IsDisposed Then
             TimerMgr.Unsubscribe(Me, frmTimerMgr.TIMER_TYPE.TT_ALL)
             RaiseEvent evDispose(disposing)
         End If
