@@ -10,16 +10,23 @@ Public Module Ui
     Sub New()
         Dim ready As New ManualResetEvent(False)
         Dim holder(0) As Control
+        Dim exStart As Exception = Nothing
         Dim t As New Thread(Sub()
-                                holder(0) = New Control()
-                                Dim h As IntPtr = holder(0).Handle
-                                ready.Set()
-                                Application.Run()
+                                Try
+                                    holder(0) = New Control()
+                                    Dim h As IntPtr = holder(0).Handle
+                                Catch ex As Exception
+                                    exStart = ex
+                                Finally
+                                    ready.Set()
+                                End Try
+                                If exStart Is Nothing Then Application.Run()
                             End Sub)
         t.SetApartmentState(ApartmentState.STA)
         t.IsBackground = True
         t.Start()
         ready.WaitOne()
+        If exStart IsNot Nothing Then Throw New InvalidOperationException("no UI thread (X display?)", exStart)
         s_ctl = holder(0)
         ' The message loop is ended before the test domain unloads, which cannot abort it while it waits for X.
         AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() s_ctl.Invoke(New Action(AddressOf Application.ExitThread))

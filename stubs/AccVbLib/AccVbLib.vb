@@ -8,7 +8,6 @@ Imports System.Text
 Public Module AccVbLib
 
     Public Enum MSGLEVEL
-        ML_Info = 0
         ML_Warning = 1
         MSG8_WARN = 1
         ML_Error = 2
@@ -32,7 +31,6 @@ Public Module AccVbLib
 
     ''' <summary>Ordered: everything past AS_Working means the application is shutting down.</summary>
     Public Enum APPSTATUS
-        AS_Starting = 0
         AS_Working = 1
         RUNNING = 1
         AS_Closing = 2
