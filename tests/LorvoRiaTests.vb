@@ -81,9 +81,16 @@ Public Class LorvoRiaTests
 
 #Disable Warning BC40008
     <Fact>
-    Public Sub ObsoleteEitpClientSendsFramedImage()
+    Public Sub ObsoleteEitpClientSendsBinaryImageByteForByte()
         Using eb As New Ebues()
-            Dim aby() As Byte = Text.Encoding.ASCII.GetBytes("image" & vbCrLf & "bytes")
+            Dim ms As New IO.MemoryStream
+            Using bmp As New Bitmap(64, 48)
+                Using g As Graphics = Graphics.FromImage(bmp)
+                    g.Clear(Color.Orange)
+                End Using
+                bmp.Save(ms, Imaging.ImageFormat.Jpeg)
+            End Using
+            Dim aby() As Byte = ms.ToArray
             Dim lsSent As New List(Of String)
             Dim bConnected As Boolean
             Dim c As cRcpClntEitp = Ui.Run(Function()
@@ -97,6 +104,7 @@ Public Class LorvoRiaTests
             Assert.True(Ui.Run(Function() c.SendImg("S1", "B1", "20261215120000000", VIDEOWINTYP.VWT_HIST, aby)))
             Assert.True(Ui.WaitFor(Function() lsSent.Count = 1))
             Assert.Equal(aby, IO.File.ReadAllBytes(IO.Path.Combine(eb.OutDir, "S1_B1_20261215120000000_3.jpg")))
+            Assert.Contains("imglen=" & aby.Length & " -> ", eb.Lines("EITP image").Last)
         End Using
     End Sub
 #Enable Warning BC40008

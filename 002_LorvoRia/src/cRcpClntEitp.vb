@@ -48,7 +48,7 @@ Public Class cRcpClntEitp
     End Sub
 
     Public Overloads Function Connect(ByVal sIpAddress As String, ByVal sTcpPort As String) As Boolean
-        Connect = TcpConnect(sIpAddress, sTcpPort, System.Text.Encoding.Default, True)
+        Connect = TcpConnect(sIpAddress, sTcpPort, System.Text.Encoding.GetEncoding(1252), True)
     End Function
 
     Public Overloads Sub Disconnect()
@@ -77,7 +77,7 @@ Public Class cRcpClntEitp
         sBuf = ""
         ' A missing byte array sends an empty body with imglen=0.
         If Not aby Is Nothing Then
-            sBuf = System.Text.Encoding.Default.GetString(aby)
+            sBuf = System.Text.Encoding.GetEncoding(1252).GetString(aby)
         End If
 
         ' imglen is the length of the converted body string, counted in characters.

@@ -122,7 +122,6 @@ Module EbuesServer
 
     ''' <summary>One image client: EITP2 (header line, then imglen bytes) or EITP (text framed by magic codes).</summary>
     Private Sub Eitp(p As Peer)
-        p.Enc = Encoding.Default
         Dim sLine As String = p.ReadLine()
         If sLine Is Nothing OrElse Not sLine.StartsWith("connect ") Then Return
         Dim bV2 As Boolean = sLine.EndsWith(" to EITP2")
