@@ -36,18 +36,13 @@ Public Class TelveRenLibTests
         End Try
     End Sub
 
-    ''' <summary>
-    ''' The answer of a request after which the server closes. Under Mono the close can overtake the
-    ''' queued sends (the answer is then lost), so an empty answer is asked for again.
-    ''' </summary>
+    ''' <summary>The answer of a request after which the server closes: whole, up to its close header.</summary>
     Private Shared Function HttpGetClosing(sPath As String) As String
-        For i As Integer = 1 To 3
-            Using cl As New RawClient(TcpFixture.Port)
-                Dim s As String = cl.HttpGet(sPath)
-                If s <> "" Then Return s
-            End Using
-        Next
-        Return ""
+        Using cl As New RawClient(TcpFixture.Port)
+            Dim s As String = cl.HttpGet(sPath)
+            Assert.EndsWith("Connection: close" & vbCrLf, s)
+            Return s
+        End Using
     End Function
 
     <Fact>

@@ -56,6 +56,49 @@ Public Class TelveRenTests
     End Sub
 
     <Fact>
+    Public Sub SendsBeforeDisconnectAreDeliveredWithoutError()
+        TcpFixture.Port()
+        Dim lsErr As New List(Of String)
+        Dim lsn As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        lsn.Start()
+        Try
+            For i As Integer = 1 To 10
+                Dim t As ctlTcpRcp = Ui.Run(Function() TcpMgr.Connect(Nothing, "127.0.0.1", CType(lsn.LocalEndpoint, Net.IPEndPoint).Port.ToString))
+                Using cl As Net.Sockets.TcpClient = lsn.AcceptTcpClient()
+                    Assert.True(Ui.WaitFor(Function() t.IsConnected))
+                    Ui.Run(Sub()
+                               AddHandler t.evTcpError, Sub(sender, sModule, sMsg, ByRef bProcessed) lsErr.Add(sMsg)
+                               For Each sLine As String In {"one", "two", "three"}
+                                   t.Send(sLine & vbCrLf)
+                               Next
+                               t.Disconnect()
+                           End Sub)
+                    cl.ReceiveTimeout = 5000
+                    Assert.Equal("one" & vbCrLf & "two" & vbCrLf & "three" & vbCrLf, New IO.StreamReader(cl.GetStream).ReadToEnd)
+                End Using
+            Next
+            Threading.Thread.Sleep(300)
+            Assert.Empty(lsErr)
+        Finally
+            lsn.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ListenOnAPortInUseNamesThePort()
+        TcpFixture.Port()
+        Dim lsn As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        lsn.Start()
+        Try
+            Dim iPort As Integer = CType(lsn.LocalEndpoint, Net.IPEndPoint).Port
+            Assert.Null(Ui.Run(Function() TcpMgr.Listen(iPort.ToString, "127.0.0.1")))
+            Assert.Contains(AccVbLib.AccVbLib.LogMgr.GetEntries, Function(s) s.Contains("Port " & iPort & " is already in use!"))
+        Finally
+            lsn.Stop()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ParseIpPortAcceptsOnlyPortNumbers()
         Dim sErr As String = Nothing
         Assert.Equal(8080US, ParseIpPort(" 8080 ", sErr))

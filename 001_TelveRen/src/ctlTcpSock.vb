@@ -87,6 +87,7 @@ Public Class ctlTcpSock
     Private Const RECEIVE_BUFSIZE = 65536
     Private Const SEND_BUFSIZE = 65536
     Private Const LISTEN_BACKLOG = 10
+    Private Const DISCONNECT_SENDWAIT_MS = 5000
     Private m_sbc As cSockBufCep = Nothing
     Private m_eStatus As TCP_SOCKET_STATUS = TCP_SOCKET_STATUS.TSS_IDLE
 
@@ -108,6 +109,7 @@ Public Class ctlTcpSock
     Private m_bNoDelay As Boolean = True
     Private m_bBlockingTime As Boolean = False
     Private m_aes As cAesManager = Nothing
+    Private m_iSendsPending As Integer = 0 ' BeginSend calls whose SendCallback has not run yet
 #End Region
 
 #Region "Public events"
@@ -161,6 +163,7 @@ Public Class ctlTcpSock
         m_sbc.Socket.ReceiveBufferSize = RECEIVE_BUFSIZE
         m_sbc.Socket.SendBufferSize = SEND_BUFSIZE
 
+        m_sbc.Cep = ep
         Try
             m_sbc.Socket.Bind(ep)
         Catch ex As Exception
@@ -169,7 +172,6 @@ Public Class ctlTcpSock
         End Try
         m_sbc.Socket.Listen(LISTEN_BACKLOG)
         m_sbc.bTcpSvr = True
-        m_sbc.Cep = ep
 
         ctlDnsRemote.SetIpAddress(RemoteCep.Address)
         ctlDnsLocal.SetIpAddress(LocalCep.Address)
@@ -364,6 +366,7 @@ Public Class ctlTcpSock
             End If
             m_i64LastByteSent = Now.Ticks
             m_sbc.Socket.BeginSend(aby, 0, aby.Length, SocketFlags.None, New AsyncCallback(AddressOf SendCallback), m_sbc)
+            Threading.Interlocked.Increment(m_iSendsPending)
         Catch ex As Exception
             ErrorHandler("Send: BeginSend failed", ex)
         End Try
@@ -448,6 +451,8 @@ Public Class ctlTcpSock
 
             Try
                 If m_sbc.Socket.Connected Then
+                    ' What was sent before goes to the system first (under Mono a disconnect can overtake queued sends)
+                    Threading.SpinWait.SpinUntil(Function() m_iSendsPending <= 0, DISCONNECT_SENDWAIT_MS)
                     m_sbc.Socket.BeginDisconnect(False, New AsyncCallback(AddressOf DisconnectCallback), m_sbc)
                     bDisconnectStarted = True
                 Else
@@ -688,7 +693,7 @@ Public Class ctlTcpSock
 
         Catch ex As Exception
 
-            If m_sbc IsNot Nothing AndAlso m_eStatus <> TCP_SOCKET_STATUS.TSS_DISCONNECTED_BY_MYSELF Then ' 2017-10-23 m_sbc IS accessible
+            If m_sbc IsNot Nothing AndAlso Not m_sbc.bDisconnecting AndAlso m_eStatus <> TCP_SOCKET_STATUS.TSS_DISCONNECTED_BY_MYSELF Then ' 2017-10-23 m_sbc IS accessible
                 If Me.IsHandleCreated Then
                     Me.BeginInvoke(New delegateError(AddressOf ErrorHandler), New Object() {"ReceiveCallback", ex})
                 End If
@@ -771,6 +776,7 @@ Public Class ctlTcpSock
 
     Private Sub SendCallback(ByVal ar As IAsyncResult)
 
+        Threading.Interlocked.Decrement(m_iSendsPending)
         If Me.IsDisposed Then Return
 
         If m_eStatus = TCP_SOCKET_STATUS.TSS_DISCONNECTED_BY_REMOTE_HOST Then
