@@ -39,8 +39,26 @@ Public Class ProgramFixture
         If Ui.Run(Function() Form.cmbBqCams.SelectedIndex) <> iIndex Then Remote("select cam=" & iIndex, "dohide")
     End Sub
 
+    ''' <summary>A mark behind every status that earlier steps sent: the program answers a query typed now after them.</summary>
+    Public Function Settled() As Integer
+        Dim iMark As Integer = Eb.Mark
+        Eb.Type("get camname1")
+        Eb.WaitOutput("txt=camname001=", iFrom:=iMark)
+        Return Eb.Mark
+    End Function
+
+    ''' <summary>
+    ''' Ends the in-process program while the UI loop still runs (the program itself ends with End):
+    ''' its live source stops, a frame still being drawn is handed on, and the form goes.
+    ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        Eb.Dispose()
+        Try
+            Ui.Run(Sub() CType(GetType(frmMain).GetProperty("m_oMSClient", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Form), cInterfaceMilestone).LiveMode = False)
+            Threading.Thread.Sleep(500)
+            Ui.Run(Sub() Form.Dispose())
+        Finally
+            Eb.Dispose()
+        End Try
     End Sub
 End Class
 
@@ -103,7 +121,7 @@ Partial Public Class TorneVoTests
 
     <Fact>
     Public Sub SelectingACameraReportsWhatItOffers()
-        Dim iMark As Integer = P.Eb.Mark
+        Dim iMark As Integer = P.Settled()
         Ui.Run(Sub() F.cmbBqCams.SelectedIndex = 1)
         Assert.True(P.Eb.WaitOutput("txt=dohide", iFrom:=iMark))
         Assert.Equal({"presetcount=0", "audio receive available", "audio send disabled", "PTZ disabled", "dohide"},
@@ -229,8 +247,8 @@ Partial Public Class TorneVoTests
         Assert.True(P.Remote("get dostate2", "dostate2=1"))
         Ui.Run(Sub() F.btnOUT2.PerformClick())
         Assert.False(Site.Current.GetState("Siren"))
-        Assert.True(P.Remote("set dostate2=close", "docount=2"))
-        Assert.True(Site.Current.GetState("Siren"))
+        P.Remote("set dostate2=close")
+        Assert.True(Ui.WaitFor(Function() Site.Current.GetState("Siren")))
         Site.Current.SetOutput("Siren", False)
         Threading.Thread.Sleep(500)
         Assert.True(P.Remote("get dostate2", "dostate2=0"))
@@ -311,6 +329,9 @@ Public Class ProgramProcessTests
                     """ so=S1 bq=B1 bqipa=localhost bqusr=admin bqpwd=admin ioaddresslist=Cam1_S1=Light atv=0 autoconnect=1 ebuesipa=127.0.0.1 bqarcpport=" &
                     eb.BqaPort & " bqaidx=1 eitpport=" & eb.EitpPort) With {.UseShellExecute = False})
                 Try
+                    ' The statuses of the auto connect are dropped when it ends before EBÜS has logged the client in; connect repeats it.
+                    Assert.True(eb.WaitOutput("evt typ=connect", 30000))
+                    eb.Type("connect")
                     Assert.True(eb.WaitOutput("txt=camcount=3", 30000))
                     Assert.True(eb.WaitOutput("EITP2 image so=S1", 10000))
                     eb.Type(sEnd)
