@@ -125,6 +125,8 @@ Module EbuesServer
         Dim sLine As String = p.ReadLine()
         If sLine Is Nothing OrElse Not sLine.StartsWith("connect ") Then Return
         Dim bV2 As Boolean = sLine.EndsWith(" to EITP2")
+        ' EITP2 clients write text in the system's encoding, EITP clients in code page 1252, in which the line was read (it keeps every byte).
+        If bV2 Then p.Enc = Encoding.Default : sLine = p.Enc.GetString(Encoding.GetEncoding(1252).GetBytes(sLine))
         p.WriteLine("connect OK")
         Print(If(bV2, "EITP2 ", "EITP ") & sLine)
         Do
