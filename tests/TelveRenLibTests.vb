@@ -16,7 +16,10 @@ Public Class TelveRenLibTests
             Assert.StartsWith("HTTP/1.1 200 OK", s)
             Assert.Contains("Content-Type: image/jpeg", s)
             Assert.Contains("Content-Length: 7" & vbCrLf, s)
-            Assert.Contains(vbCrLf & vbCrLf & Text.Encoding.GetEncoding(1252).GetString(aby), s)
+            Assert.EndsWith(vbCrLf & vbCrLf & Text.Encoding.GetEncoding(1252).GetString(aby), s)
+            ' The connection stays open: the next answer follows the body right away.
+            cl.Send("GET /pic.jpg HTTP/1.1" & vbCrLf & "Host: localhost" & vbCrLf & vbCrLf)
+            Assert.Equal(s & s, cl.Receive(Function(r) r.Length >= 2 * s.Length))
         End Using
     End Sub
 
@@ -40,7 +43,7 @@ Public Class TelveRenLibTests
     Private Shared Function HttpGetClosing(sPath As String) As String
         Using cl As New RawClient(TcpFixture.Port)
             Dim s As String = cl.HttpGet(sPath)
-            Assert.EndsWith("Connection: close" & vbCrLf, s)
+            Assert.EndsWith("Connection: close" & vbCrLf & vbCrLf, s)
             Return s
         End Using
     End Function
@@ -88,11 +91,18 @@ Public Class TelveRenLibTests
 
     <Fact>
     Public Sub HttpClientRaisesErrorWhenServerIsUnreachable()
-        Dim sErr As String = Nothing
+        Dim lsErr As New List(Of String)
         Dim c48 As cClntHttp48 = Ui.Run(Function() New cClntHttp48)
-        AddHandler c48.evError, Sub(ByRef s) sErr = s
-        Ui.Run(Sub() c48.SendHttpReq("http://127.0.0.1:" & Ui.FreePort & "/a"))
-        Assert.True(Ui.WaitFor(Function() sErr IsNot Nothing))
+        Dim c As cClntHttp = Ui.Run(Function() New cClntHttp)
+        AddHandler c48.evError, Sub(ByRef s) lsErr.Add(s)
+        AddHandler c.evError, Sub(ByRef s) lsErr.Add(s)
+        Dim sHost As String = "http://127.0.0.1:" & Ui.FreePort
+        Ui.Run(Sub()
+                   c48.SendHttpReq(sHost & "/a")
+                   c48.SendHttpReq(sHost, "/p", "posted48")
+                   c.SendHttpReq(sHost, "/p", "posted")
+               End Sub)
+        Assert.True(Ui.WaitFor(Function() lsErr.Count = 3))
     End Sub
 
     Private Shared Function NewSmtp(iPort As Integer) As cClntSmtp
@@ -128,6 +138,15 @@ Public Class TelveRenLibTests
         Assert.Equal(Color.Lime, Ui.Run(Function() f.cbCheckServer.BackColor))
         Ui.Run(Sub() f.cbSendEmail.PerformClick())
         Assert.True(Ui.WaitFor(Function() iSent = 3, 15000))
+        ' Given while one is being sent, a mail waits; a mail refused meanwhile leaves the send going.
+        Ui.Run(Sub() f.SendEmail("slow four", "fourth body"))
+        Assert.True(Ui.WaitFor(Function() f.Status.EndsWith("in progress..."), 5000))
+        Ui.Run(Sub()
+                   Assert.True(f.SendEmail("five", "fifth body"))
+                   Assert.False(f.SendEmail("bad", "x", sEmailTo:="not an address"))
+               End Sub)
+        Assert.True(Ui.WaitFor(Function() iSent = 5, 15000))
+        Assert.Contains(Servers.Mails, Function(m) m.Contains("fifth body"))
     End Sub
 
     <Fact>

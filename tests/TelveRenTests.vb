@@ -45,10 +45,20 @@ Public Class TelveRenTests
     End Sub
 
     <Fact>
+    Public Sub RcpConnectWithAnInvalidKeyIsNotAccepted()
+        Using cl As New RawClient(TcpFixture.Port)
+            cl.Send("connect tester to TEST_RCP acryt=%%%" & vbCrLf)
+            Threading.Thread.Sleep(300)
+            cl.Send("cmd=alive" & vbTab & "id=1" & vbCrLf)
+            Assert.DoesNotContain("rsp=", cl.Receive(Function(s) s.Contains("rsp=")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ListenTimeoutClosesSilentConnection()
         TcpFixture.Port()
         Dim iPort As Integer = Ui.FreePort
-        Ui.Run(Sub() TcpMgr.Listen(iPort.ToString, "127.0.0.1", True, 1))
+        Ui.Run(Sub() TcpMgr.Listen(iPort.ToString, , True, 1))
         Using cl As New Net.Sockets.TcpClient("127.0.0.1", iPort)
             cl.ReceiveTimeout = 6000
             Assert.Equal(0, cl.GetStream.Read(New Byte(9) {}, 0, 10))
@@ -78,6 +88,41 @@ Public Class TelveRenTests
                 End Using
             Next
             Threading.Thread.Sleep(300)
+            Assert.Empty(lsErr)
+        Finally
+            lsn.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub EncryptedStreamStartsAnewWithANewConnection()
+        Dim abyKey() As Byte = Enumerable.Range(1, 33).Select(Function(i) CByte(i)).ToArray
+        Dim abyPkt() As Byte = New AccVbLib.cAesManager(abyKey).Encrypt(Text.Encoding.ASCII.GetBytes("hello"))
+        Dim abyFrame() As Byte = BitConverter.GetBytes(abyPkt.Length).Concat(abyPkt).ToArray
+        Dim lsRcv As New List(Of String), lsErr As New List(Of String)
+        Dim lsn As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        lsn.Start()
+        Dim sock As ctlTcpSock = Ui.Run(Function()
+                                            Dim s As New ctlTcpSock
+                                            Dim h As IntPtr = s.Handle
+                                            AddHandler s.evTcpDataArrival, Sub(sender, aby) lsRcv.Add(Text.Encoding.ASCII.GetString(aby))
+                                            AddHandler s.evTcpError, Sub(sender, sMsg) lsErr.Add(sMsg)
+                                            Return s
+                                        End Function)
+        Try
+            ' The first peer drops in the middle of a packet; the second sends a whole one.
+            For Each iLen As Integer In {abyFrame.Length - 5, abyFrame.Length}
+                Assert.True(Ui.WaitFor(Function() Not sock.IsBusy))
+                Ui.Run(Sub() sock.Connect("127.0.0.1", CType(lsn.LocalEndpoint, Net.IPEndPoint).Port.ToString))
+                Using cl As Net.Sockets.TcpClient = lsn.AcceptTcpClient()
+                    Assert.True(Ui.WaitFor(Function() sock.IsConnected))
+                    Ui.Run(Sub() sock.ActivateAes(abyKey))
+                    cl.GetStream.Write(abyFrame, 0, iLen)
+                    Threading.Thread.Sleep(300)
+                End Using
+            Next
+            Assert.True(Ui.WaitFor(Function() lsRcv.Count > 0))
+            Assert.Equal({"hello"}, lsRcv)
             Assert.Empty(lsErr)
         Finally
             lsn.Stop()

@@ -150,19 +150,26 @@ Public Class cClntHttp
 	Private Sub GetRequestStreamCallback(asynchronousResult As IAsyncResult)
 		Dim reqHttp As HttpWebRequest = asynchronousResult.AsyncState
 		Dim iarRspStream As IAsyncResult
-		Dim reqStream As Stream = reqHttp.EndGetRequestStream(asynchronousResult)
-		' Read at callback time, so this is the body from the most recent SendHttpReq call.
-		Dim sData As String = m_sPostData
+		Try
+			Dim reqStream As Stream = reqHttp.EndGetRequestStream(asynchronousResult)
+			' Read at callback time, so this is the body from the most recent SendHttpReq call.
+			Dim sData As String = m_sPostData
 
-		'Convert the string into a byte array.
-		Dim byteArray() As Byte = Encoding.UTF8.GetBytes(sData)
+			'Convert the string into a byte array.
+			Dim byteArray() As Byte = Encoding.UTF8.GetBytes(sData)
 
-		'write the data p.d.
-		reqStream.Write(byteArray, 0, byteArray.Length)
-		reqStream.Close()
+			'write the data p.d.
+			reqStream.Write(byteArray, 0, byteArray.Length)
+			reqStream.Close()
 
-		' The response is requested only after closing the stream, which completes the body.
-		iarRspStream = reqHttp.BeginGetResponse(AddressOf GetResponseCallback, reqHttp)
+			' The response is requested only after closing the stream, which completes the body.
+			iarRspStream = reqHttp.BeginGetResponse(AddressOf GetResponseCallback, reqHttp)
+		Catch ex As Exception
+			' A refused or dropped connection is raised as evError, as in GetResponseCallback.
+			If AccVb_AppStatus = APPSTATUS.RUNNING Then
+				m_WFSC.Post(AddressOf FireErrorOnCallThread, ex)
+			End If
+		End Try
 	End Sub
 
 	'callback for get response thread

@@ -72,10 +72,9 @@ Public Class cClntSmtp
             Return False
         End If
 
-        'Check busy
+        'Check busy: the email waits in the queue until the one being sent is done
         If m_smtpmode <> cClntSmtp.eSMTPMODE.SMTPMODE_Idle Then
-            EmailError("Couldn't send email '" & MailMessage.Subject & "' to " & MailMessage.To.ToString & " because SMTP connection is busy", bCheckServerViaTestmail)
-            Return False
+            DisplayNewStatus("Email '" & MailMessage.Subject & "' to " & MailMessage.To.ToString & " is queued because SMTP connection is busy")
         End If
 
         eMode = eSMTPMODE.SMTPMODE_SendEmail
@@ -142,7 +141,6 @@ Public Class cClntSmtp
             cbSendEmail.BackColor = Color.Red
             RaiseEvent evError(sErr)
         End If
-        m_smtpmode = eSMTPMODE.SMTPMODE_Idle
     End Sub
 
     Public Sub StopEmail()
@@ -240,6 +238,7 @@ Public Class cClntSmtp
             progress.Progress(m_iMaxQueueLen - m_qEmailTasks.Count, m_iMaxQueueLen)
         Catch ex As Exception
             EmailError(AccVbLib.AccVbLib.AccVb_ToString(ex, False), m_smtpmode = cClntSmtp.eSMTPMODE.SMTPMODE_CheckServer)
+            m_smtpmode = eSMTPMODE.SMTPMODE_Idle
         End Try
     End Sub
 
@@ -259,6 +258,7 @@ Public Class cClntSmtp
         If Not e.Error Is Nothing Then
             sError = AccVbLib.AccVbLib.AccVb_ToString(e.Error, False)
             EmailError("Couldn't send email because " & sError, m_smtpmode = cClntSmtp.eSMTPMODE.SMTPMODE_CheckServer)
+            m_smtpmode = eSMTPMODE.SMTPMODE_Idle
         Else
             Select Case eMode
                 Case eSMTPMODE.SMTPMODE_CheckServer

@@ -45,9 +45,9 @@ Partial Public Class cRcpSvrHttp
         TcpSend("HTTP/" & m_sHttpVer & " " & sHttpStatus & vbCrLf)
         TcpSend("Server: " & cnstHttpSvrName & "/" & cnstHttpSvrVersion & " (Windows)" & vbCrLf)
         If bClose = True Then
-            TcpSend("Connection: close" & vbCrLf)
-            ' The close header goes out before Dispose. Nothing more can be sent on this
-            ' connection afterwards.
+            TcpSend("Connection: close" & vbCrLf & vbCrLf)
+            ' The close header and the empty line that ends the header go out before Dispose.
+            ' Nothing more can be sent on this connection afterwards.
             Me.Dispose()
         Else
             TcpSend("Connection: Keep-Alive" & vbCrLf)
@@ -220,7 +220,6 @@ Partial Public Class cRcpSvrHttp
         ' The empty line ends the header. The body must follow it.
         TcpSend(vbCrLf)
         TcpSend(bData)
-        TcpSend(vbCrLf)
         LogMgr.LogMsg(Me, "cRcpSvrHttp: data sent!", 15)
     End Sub
 

@@ -219,6 +219,7 @@ Public Class cRcpSvrNplBase
                                           " tries to connect to " & LocalRcpEndpointDescription & ": '" & sAesKey & "'",
                                           eLogLevel:=2)
                             bThisIsForMe = False
+                            m_bConnectOK = False
                             Exit Sub
                         End Try
 

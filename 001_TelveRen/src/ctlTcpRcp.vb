@@ -151,6 +151,8 @@ Partial Public Class ctlTcpRcp
         s_bDisconnecting = True
 
         AccVbLib.AccVbLib.LogMgr.LogMsg(Me, "TCP[" & m_lIdx & "].Disconnect", cLogMgr.LOG_ENTRY_TYPE.ET_OutboundSmallControl)
+        ' Released first, so a closed event that the socket raises while disconnecting cannot dispose it
+        If (bDontDisposeRcp) Then m_oRcp = Nothing
         Me.ctlTcpSock1.Disconnect()
 
         ResetConnectionParams(bDontDisposeRcp)

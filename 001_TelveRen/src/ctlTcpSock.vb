@@ -146,6 +146,7 @@ Public Class ctlTcpSock
             Return False
         End If
 
+        If Len(sHostNameOrAddress) = 0 Then sHostNameOrAddress = cnstIpV4AddressAny ' no host: every address of this PC
         Dim ep As IPEndPoint = GetCEP(sHostNameOrAddress, sTcpPort, "Listen")
         If ep Is Nothing Then Return False
 
@@ -847,6 +848,12 @@ Public Class ctlTcpSock
         If m_aes IsNot Nothing Then
             Static lngWaitingBytes As Integer = 0
             Static lngBytes() As Byte = {}
+            Static aesOfCache As cAesManager = Nothing
+            If aesOfCache IsNot m_aes Then ' a new connection or key: what the old stream left is void
+                lngWaitingBytes = 0
+                lngBytes = {}
+                aesOfCache = m_aes
+            End If
             Dim aby2() As Byte
             Dim lngPacketsDecoded As Integer = 0
             Dim lngBytesDecoded As Integer = 0

@@ -432,7 +432,17 @@ Public Class ctlUdpSock
       End If
       ' EndReceive sets the local copy us.iep to the sender's endpoint. That copy is handed to
       ' ReceiveHandler to display and resolve the sender.
-      Dim aby() As Byte = uc.EndReceive(ar, us.iep)
+      Dim aby() As Byte
+      Try
+        aby = uc.EndReceive(ar, us.iep)
+      Catch ex As SocketException
+        ' e.g. a reset reported for an earlier send to a port without listener: it is shown, and listening goes on
+        If Me.IsHandleCreated Then
+          Me.BeginInvoke(New delegateError(AddressOf ErrorHandler), "ReceiveCallback - ", ex)
+        End If
+        us.uc.BeginReceive(AddressOf ReceiveCallback, us)
+        Return
+      End Try
       m_i64LastByteReceived = Now.Ticks
       If Me.IsHandleCreated Then
         ' Data is passed to the UI thread so the event and label updates run where the controls
