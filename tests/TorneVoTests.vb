@@ -254,6 +254,12 @@ Partial Public Class TorneVoTests
         Assert.True(P.Remote("get dostate2", "dostate2=0"))
         Assert.True(P.Remote("get docount", "docount=2"))
         Assert.Equal("2", Ui.Run(Function() F.txtIOCount.Text))
+        ' Without a camera, as before the login, the query is passed over without an error.
+        Ui.Run(Sub() F.cmbBqCams.Items.Clear())
+        Dim iLog As Integer = AccVbLib.AccVbLib.LogMgr.GetEntries.Length
+        P.Remote("get docount")
+        Assert.True(P.Remote("connect", "camcount=3"))
+        Assert.DoesNotContain(AccVbLib.AccVbLib.LogMgr.GetEntries.Skip(iLog), Function(s) s.Contains("Exception"))
     End Sub
 
     <Fact>

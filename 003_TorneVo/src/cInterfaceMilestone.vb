@@ -315,8 +315,8 @@ Public Class cInterfaceMilestone
                     _ioitem.IOState = IOItem.STATE.INACTIVE
 
                 ElseIf ev.EventHeader.Message.Contains("Input Deactivated") Then
-                    RaiseEvent evInputChanged(_ioitem.IOText, IOItem.STATE.INACTIVE)
                     _ioitem.IOState = IOItem.STATE.INACTIVE
+                    RaiseEvent evInputChanged(_ioitem.IOText, IOItem.STATE.INACTIVE)
                 End If
             End If
         Next _eventItem

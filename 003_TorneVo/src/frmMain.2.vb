@@ -124,8 +124,8 @@ Partial Class frmMain
                 MoveCamStop()
 
             Case "get docount"
-                ' Needs a selected camera, as the name is taken from the current selection.
-                iIOCount = m_oMSClient.GetIOCount(cmbBqCams.SelectedItem.ToString())
+                ' The name is taken from the current selection; without one (e.g. before the login) the count stays 0.
+                If cmbBqCams.SelectedItem IsNot Nothing Then iIOCount = m_oMSClient.GetIOCount(cmbBqCams.SelectedItem.ToString())
                 ' A count of zero or less sends no status and leaves the text box unchanged.
                 If (iIOCount > 0) Then
                     SendStatus("docount=" & iIOCount.ToString())

@@ -366,8 +366,13 @@ Partial Friend Class frmMain
                 ' Split Client (BQA + View)
                 '
                 Dim ms As New MemoryStream(abImg)
-                Me.PictureBox1.Image = System.Drawing.Image.FromStream(ms)
+                Dim imgOld As Image = Me.PictureBox1.Image
+                ' A copy is shown, as an image read from a stream needs that stream while it lives.
+                Using img As Image = System.Drawing.Image.FromStream(ms)
+                    Me.PictureBox1.Image = New Bitmap(img)
+                End Using
                 ms.Close()
+                If imgOld IsNot Nothing Then imgOld.Dispose()
 
             End If
 
