@@ -139,7 +139,7 @@ Public Class cDnsAsync
       dnsdata.m_sError = "cDnsAsync.GetHostAddressesCallback for '" & m_sModule & "': Invalid hostname or IP address '" & dnsdata.m_sHostNameOrAddress & "': " & ex.ToString
     End Try
 
-    If bEntryFound = False Then
+    If bEntryFound = False AndAlso dnsdata.m_sError Is Nothing Then ' a failed lookup keeps its own cause
       dnsdata.m_sError = "cDnsAsync.GetHostAddressesCallback for '" & m_sModule & "': No suitable " & dnsdata.m_adrfam.ToString & " address entry found in DNS for hostname '" & dnsdata.m_sHostNameOrAddress & "'"
     Else
       If bSeveralAddressesAvailable = True Then

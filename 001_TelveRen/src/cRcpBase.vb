@@ -342,6 +342,7 @@ Public MustInherit Class cRcpBase
     If m_oTcp Is Nothing Then Return
     If TwoAre Then
       oRcp = Me
+      m_tcpinfo.ThisIsForMe()
       p_sLocalHostName = m_oTcp.LocalHost
       p_losStatus(0) = "Connection accepted"
     End If

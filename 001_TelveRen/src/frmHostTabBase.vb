@@ -585,7 +585,7 @@ Public Class frmHostTabBase
       sItemToSelect = Replace(sItemToSelect, ",", "_")
       sItemToSelect = Replace(sItemToSelect, ";", "_")
       ' The new row is appended after the last one; the list count equals the row count.
-      p_oHosts.SetSubItem(lbHostNames.Items.Count + 1, HTCOLS.HT_HOSTNAME, tbNewHostName.Text)
+      p_oHosts.SetSubItem(lbHostNames.Items.Count + 1, HTCOLS.HT_HOSTNAME, sItemToSelect)
       StoreHostTab()
       AccVbLib.AccVb_SelectListboxItem(lbHostNames, sItemToSelect, False)
     End If
@@ -625,7 +625,7 @@ Public Class frmHostTabBase
       sItemToSelect = Replace(sItemToSelect, "|", "_")
       sItemToSelect = Replace(sItemToSelect, ",", "_")
       sItemToSelect = Replace(sItemToSelect, ";", "_")
-      p_oHosts.SetSubItem(lbHostNames.SelectedIndex + 1, HTCOLS.HT_HOSTNAME, tbNewHostName.Text)
+      p_oHosts.SetSubItem(lbHostNames.SelectedIndex + 1, HTCOLS.HT_HOSTNAME, sItemToSelect)
       StoreHostTab()
       AccVbLib.AccVb_SelectListboxItem(lbHostNames, sItemToSelect, False)
     End If
