@@ -85,8 +85,7 @@ Public Class cRcpClntEitp
         sMsg = sHdr & sBuf & "magic code=EBÜS Bildübertragung Ende" & vbCrLf
         If Not TcpSend(sMsg) Then
             p_losStatus(m_iMyStatusIdx) = "could not send img " & m_lImgCtrSent + 1
-            ' After a failed send, no image is pending any more.
-            m_sSentImg = ""
+            ' The image sent before stays pending: its acknowledgement may still come.
             Return False
         End If
         ' Key format is so:bq:time->type, e.g. "A:3:12:00->2". The acknowledgement handler builds
