@@ -205,8 +205,10 @@ Public Class cClntHttp
 			oAsync(1) = aBytes
 			m_WFSC.Post(AddressOf FireEventOnCallThread, oAsync)
 		Catch ex As Exception
-			' HTTP error statuses arrive here as exceptions. Nothing is posted unless the
-			' application is running, so no event fires during shutdown.
+			' HTTP error statuses arrive here as exceptions; their response is closed to release the
+			' connection. Nothing is posted unless the application is running, so no event fires
+			' during shutdown.
+			If TypeOf ex Is WebException AndAlso CType(ex, WebException).Response IsNot Nothing Then CType(ex, WebException).Response.Close()
 			If AccVb_AppStatus = APPSTATUS.RUNNING Then
 				m_WFSC.Post(AddressOf FireErrorOnCallThread, ex)
 			End If

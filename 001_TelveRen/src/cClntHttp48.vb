@@ -182,8 +182,9 @@ Public Class cClntHttp48
 			m_WFSC.Post(AddressOf FireEventOnCallThread, oAsync)
 		Catch Wexc As System.Net.WebException
 			Dim sRsp As String = Wexc.Status
-			' HTTP error statuses arrive here. Both handlers post only while the application is
-			' running.
+			' HTTP error statuses arrive here; their response is closed to release the connection.
+			' Both handlers post only while the application is running.
+			If Wexc.Response IsNot Nothing Then Wexc.Response.Close()
 			If AccVb_AppStatus = APPSTATUS.RUNNING Then
 				m_WFSC.Post(AddressOf FireErrorOnCallThread, Wexc)
 			End If

@@ -117,7 +117,7 @@ Public MustInherit Class cRcpBase
       For Each sStatus As String In p_losStatus
         ' Only non-empty output gets a separator, so an empty entry adds nothing. For example
         ' {"", "Connected", "Login"} gives "Connected - Login".
-        If sb.Length Then sb.Append(" - ")
+        If sb.Length > 0 AndAlso Len(sStatus) > 0 Then sb.Append(" - ")
         sb.Append(sStatus)
       Next
       Return sb.ToString()

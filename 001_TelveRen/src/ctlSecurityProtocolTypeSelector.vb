@@ -7,9 +7,10 @@ Public Class ctlSecurityProtocolTypeSelector
 
     ''' <summary>
     ''' Subscribing here and removing the handler in Disposed keeps the tooltip following the
-    ''' application language while the control exists.
+    ''' application language while the control exists. A recreated handle replaces the subscription.
     ''' </summary>
     Private Sub ctlSecurityProtocolTypeSelector_HandleCreated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.HandleCreated
+        RemoveHandler AccVbLib.evLanguage, AddressOf LanguageHandler
         AddHandler AccVbLib.evLanguage, AddressOf LanguageHandler
         LanguageHandler()
 

@@ -505,8 +505,9 @@ Partial Public Class ctlTcpRcp
                     AccVbLib.cObjectMgr.DisposeObj(sbc)
                 End If
             Catch ex As Exception
-                ' If the caller's address cannot be read, a warning is shown and no event is
-                ' raised.
+                ' If the caller's address cannot be read, a warning is shown, no event is
+                ' raised and the connection is disposed.
+                If Not bOk Then AccVbLib.cObjectMgr.DisposeObj(sbc)
                 AccVbLib.AccVbLib.AccVb_Msg(Me, AccVbLib.AccVbLib.MSGLEVEL.ML_Warning, "Annahme von TCP Verbindungen", "IP-Adresse des Anrufers konnte nicht ermittelt werden." & vbLf, "", Nothing, ex.ToString, "TcpErrAcceptFailed_NoIpaAvailable", AccVbLib.AccVbLib.MSG_ACCEPTSTAT.MAS_OK_Cancel__Ok, True, True)
             End Try
         Finally

@@ -370,6 +370,7 @@ Public Class ctlTcpSock
             Threading.Interlocked.Increment(m_iSendsPending)
         Catch ex As Exception
             ErrorHandler("Send: BeginSend failed", ex)
+            Return False
         End Try
 
         Return True
@@ -709,12 +710,14 @@ Public Class ctlTcpSock
         If m_sbc Is Nothing Then
             ' socket has just been disposed while BeginInvoke() was processed
             ' in AcceptCallback
+            DisposeObj(sbc)
             Return
         End If
 
         If m_sbc.bDisconnecting Then
             ' socket object is disposed while BeginInvoke() was processed
             ' in AcceptCallback
+            DisposeObj(sbc)
             Return
         End If
 

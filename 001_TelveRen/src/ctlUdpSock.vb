@@ -312,6 +312,7 @@ Public Class ctlUdpSock
 
   Public Function StopUdp() As Boolean
     m_qDataSnd.Clear()
+    m_ufGather = Nothing
     m_i64SndBytes = 0
     m_i64RcvBytes = 0
     m_i64SndPackets = 0
