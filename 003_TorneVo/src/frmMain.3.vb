@@ -489,9 +489,9 @@ Partial Friend Class frmMain
             Me.txtPANSpeed.Text = "0"
 
             Me.txtTILTValue.Text = "-1"
-            ' The text is parsed with the current culture. Under a culture with a decimal comma
-            ' "0,25" gives 0.25; where the comma is a group separator it parses as 25.
-            Me.txtTILTSpeed.Text = "0,25"
+            ' The text is written and parsed with the current culture, so it reads back as 0.25
+            ' whatever the decimal sign.
+            Me.txtTILTSpeed.Text = CStr(0.25)
 
             Me.txtZOOMValue.Text = "0"
             Me.txtZOOMSpeed.Text = "0"
@@ -523,7 +523,7 @@ Partial Friend Class frmMain
             Me.txtPANSpeed.Text = "0"
 
             Me.txtTILTValue.Text = "1"
-            Me.txtTILTSpeed.Text = "0,25"
+            Me.txtTILTSpeed.Text = CStr(0.25)
 
             Me.txtZOOMValue.Text = "0"
             Me.txtZOOMSpeed.Text = "0"
@@ -553,7 +553,7 @@ Partial Friend Class frmMain
 
         If Not m_bMoveRight Then
             Me.txtPANValue.Text = "1"
-            Me.txtPANSpeed.Text = "0,25"
+            Me.txtPANSpeed.Text = CStr(0.25)
 
             Me.txtTILTValue.Text = "0"
             Me.txtTILTSpeed.Text = "0"
@@ -586,7 +586,7 @@ Partial Friend Class frmMain
 
         If Not m_bMoveLeft Then
             Me.txtPANValue.Text = "-1"
-            Me.txtPANSpeed.Text = "0,25"
+            Me.txtPANSpeed.Text = CStr(0.25)
 
             Me.txtTILTValue.Text = "1"
             Me.txtTILTSpeed.Text = "0"
@@ -624,7 +624,7 @@ Partial Friend Class frmMain
             Me.txtTILTSpeed.Text = "0"
 
             Me.txtZOOMValue.Text = "1"
-            Me.txtZOOMSpeed.Text = "0,25"
+            Me.txtZOOMSpeed.Text = CStr(0.25)
 
             Double.TryParse(Me.txtPANValue.Text.ToString, dPanValue)
             Double.TryParse(Me.txtPANSpeed.Text.ToString, dPanSpeed)
@@ -656,7 +656,7 @@ Partial Friend Class frmMain
             Me.txtTILTSpeed.Text = "0"
 
             Me.txtZOOMValue.Text = "-1"
-            Me.txtZOOMSpeed.Text = "0,25"
+            Me.txtZOOMSpeed.Text = CStr(0.25)
 
             Double.TryParse(Me.txtPANValue.Text.ToString, dPanValue)
             Double.TryParse(Me.txtPANSpeed.Text.ToString, dPanSpeed)

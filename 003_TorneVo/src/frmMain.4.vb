@@ -295,7 +295,8 @@ Partial Friend Class frmMain
             Return
         End If
         ' The frame is taken from what the viewer shows, not from the event args, and its size is
-        ' the one passed to SendImg.
+        ' the one passed to SendImg. The frame taken before is freed first.
+        If m_Bitmap IsNot Nothing Then m_Bitmap.Dispose()
         m_Bitmap = m_ImageViewer.GetCurrentDisplayedImageAsBitmap()
         If m_Bitmap Is Nothing Then Return
 
