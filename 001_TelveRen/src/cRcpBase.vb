@@ -322,12 +322,12 @@ Public MustInherit Class cRcpBase
 
   Private Sub m_oTcp_evTcpReceiveString(Sender As ctlTcpRcp, ByRef sData As String, ByRef oRcp As IRcp) Handles m_oTcp.evTcpReceiveString
     If IsDisposed() Then Return
-    Dim TwoAre As Boolean = False
-    RaiseEvent evTcpIncomingData(sData, TwoAre)
+    Dim bIsForMe As Boolean = False
+    RaiseEvent evTcpIncomingData(sData, bIsForMe)
     ' An event handler may have called TcpDisconnect, so the socket reference has to be checked
     ' again.
     If m_oTcp Is Nothing Then Return
-    If TwoAre Then
+    If bIsForMe Then
       oRcp = Me
       m_tcpinfo.ThisIsForMe()
       p_sLocalHostName = m_oTcp.LocalHost
@@ -337,10 +337,10 @@ Public MustInherit Class cRcpBase
 
   Private Sub m_oTcp_evTcpReceive(Sender As ctlTcpRcp, ByRef aby() As Byte, ByRef oRcp As IRcp) Handles m_oTcp.evTcpReceive
     If IsDisposed() Then Return
-    Dim TwoAre As Boolean = False
-    RaiseEvent evTcpIncomingBytes(aby, TwoAre)
+    Dim bIsForMe As Boolean = False
+    RaiseEvent evTcpIncomingBytes(aby, bIsForMe)
     If m_oTcp Is Nothing Then Return
-    If TwoAre Then
+    If bIsForMe Then
       oRcp = Me
       m_tcpinfo.ThisIsForMe()
       p_sLocalHostName = m_oTcp.LocalHost
@@ -385,12 +385,12 @@ Public MustInherit Class cRcpBase
 
   Private Function GetLocalCep() As String
     If m_oTcp Is Nothing Then Return "?"
-    If m_oTcp.LocalIP = "0.0.0.0" Then Return "?"
+    If m_oTcp.LocalIP = cnstIpV4AddressAny Then Return "?"
     Return m_oTcp.LocalIP & ":" & m_oTcp.LocalPort
   End Function
 
   Private Function GetRemoteCep() As String
-    If m_oTcp Is Nothing OrElse m_oTcp.RemoteIP = "0.0.0.0" Then
+    If m_oTcp Is Nothing OrElse m_oTcp.RemoteIP = cnstIpV4AddressAny Then
       If Len(p_sIpaToConnect) Then
         Return p_sIpaToConnect & ":" & p_sPortToConnect
       Else : Return "?"
@@ -399,7 +399,7 @@ Public MustInherit Class cRcpBase
     Return m_oTcp.RemoteIP & ":" & m_oTcp.RemotePort
   End Function
   Private Function GetRemoteCepWithoutPort() As String
-    If m_oTcp Is Nothing OrElse m_oTcp.RemoteIP = "0.0.0.0" Then
+    If m_oTcp Is Nothing OrElse m_oTcp.RemoteIP = cnstIpV4AddressAny Then
       If Len(p_sIpaToConnect) Then
         Return p_sIpaToConnect
       Else : Return "?"

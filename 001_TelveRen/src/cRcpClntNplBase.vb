@@ -254,10 +254,9 @@ Public Class cRcpClntNplBase
     sLine = m_sLastSentCmd & vbCrLf
     If TcpSend(sLine) Then
       If m_bEncrypt Then
-        Using SEC As New cSEC(cnstRcpString)
-          Dim baAesKey As Byte() = baKey.ToArray
-          If SEC.Encode(baAesKey) Then
-            Tcp.ActivateAes(baAesKey)
+        Using oSec As New cSEC(cnstRcpString)
+          If oSec.Encode(baKey) Then
+            Tcp.ActivateAes(baKey)
           End If
         End Using
       End If
@@ -363,11 +362,11 @@ Public Class cRcpClntNplBase
           Case "please authenticate"
             If m_eConStat = CONSTAT.CONSTAT_LOGIN Then
               Dim sAuth As String
-              Dim SEC As cSEC
+              Dim oSec As cSEC
               sAuth = m_sRcpPwd & .GetValue("aid", "")
-              SEC = New cSEC(m_sRcpKey)
-              SEC.Encode(sAuth)
-              DisposeObj(SEC)
+              oSec = New cSEC(m_sRcpKey)
+              oSec.Encode(sAuth)
+              DisposeObj(oSec)
               sAuth = AccVb_String2Hex(sAuth)
               RcpSendCmd("auth" & vbTab & "auth=" & sAuth, "", 30)
               SetStatus(CONSTAT.CONSTAT_AUTH)
@@ -410,9 +409,9 @@ Public Class cRcpClntNplBase
             RemoteRcpEndpointDescription & " via " & p_sRcpName & ": " & AccVb_Escaping(sLine), _
             2)
         End If
-      Catch Exception As Exception
+      Catch ex As Exception
         AccVb_Msg(Me, MSGLEVEL.MSG_FATAL, Me.GetType().ToString & ".cRcpClntNplBase.m_oDefragLines_evLineComplete", _
-          Exception.ToString, "?", Nothing, _
+          ex.ToString, "?", Nothing, _
           "Remote endpoint: " & RemoteRcpEndpointDescription & vbLf & _
           "Login name: " & m_sMyLoginName & vbLf & _
           "Connection index: " & CStr(TcpIndex) & vbLf & _

@@ -224,11 +224,9 @@ Public Class cRcpSvrNplBase
                         End Try
 
                         If Not abKey Is Nothing Then
-                            Dim CryptoX1 As New cSEC(cnstRcpString)
-                            Using CryptoX1
-                                Dim abKey2 As Byte() = System.Linq.Enumerable.ToArray(abKey)
-                                If CryptoX1.Encode(abKey2) Then
-                                    Tcp.ActivateAes(abKey2)
+                            Using oSec As New cSEC(cnstRcpString)
+                                If oSec.Encode(abKey) Then
+                                    Tcp.ActivateAes(abKey)
                                 End If
                             End Using
                         End If
@@ -342,7 +340,7 @@ Public Class cRcpSvrNplBase
                     Dim sbAdditionalInfo As New System.Text.StringBuilder()
                     For Each sVersionInfo As String In losVersionInfos
                         sbAdditionalInfo.Append(sVersionInfo)
-                        sbAdditionalInfo.Append(CChar(vbTab))
+                        sbAdditionalInfo.Append(vbTab)
                     Next
 
                     Dim oMyTcpStrEncoder As System.Text.Encoding = Tcp.StringEncoder
@@ -424,15 +422,14 @@ Public Class cRcpSvrNplBase
                         Dim sAuth As String = slValues.GetValue("auth", "")
                         Dim baAuth() As Byte = AccVb_Hex2aByte(sAuth, True)
 
-                        Dim oCryptoX As New cSEC(m_sRcpKey)
-                        If oCryptoX.Decode(baAuth, False) Then
-                            Dim oEncoderX As System.Text.Encoding = System.Text.Encoding.GetEncoding(1252)
-                            sAuthClear = oEncoderX.GetString(baAuth)
+                        Dim oSec As New cSEC(m_sRcpKey)
+                        If oSec.Decode(baAuth, False) Then
+                            sAuthClear = System.Text.Encoding.GetEncoding(1252).GetString(baAuth)
                             If sAuthClear = sPwd & CStr(m_lRcpAuthId) Then
                                 bPwdIsValid = True
                             End If
                         End If
-                        cObjectMgr.DisposeObj(oCryptoX)
+                        cObjectMgr.DisposeObj(oSec)
                     End If
 
                     If bPwdIsValid Then
@@ -559,12 +556,12 @@ Public Class cRcpSvrNplBase
                       & sReason, eLogLevel:=13)
         If m_eConStat = CONSTAT.CONSTAT_CLOSED Then Exit Sub
 
-        Static bIisInSub As Boolean = False
-        If bIisInSub Then
+        Static bIsInSub As Boolean = False
+        If bIsInSub Then
             'SyncLock-Lock funktioniert nicht, weil RaiseEvent im gleichen Thread verschachtelt ausgeführt wird
             Exit Sub
         End If
-        bIisInSub = True
+        bIsInSub = True
 
         RaiseEvent evRcpDisconnectX(eReason, sReason)
         RaiseEvent evRcpDisconnect()
@@ -577,6 +574,6 @@ Public Class cRcpSvrNplBase
         p_sRemoteRcpEndpoint = ""
         m_i64LastActivity = 0
 
-        bIisInSub = False
+        bIsInSub = False
     End Sub
 End Class

@@ -303,9 +303,8 @@ Partial Public Class ctlTcpRcp
     ''' the received data instead of Dispatcher.
     ''' </summary>
     Public Function RegisterRcpForThisSocket(oRcp As IRcp, Optional bForceRegistering As Boolean = False) As Boolean
-        ' Nothing converts to False for a Boolean, so a Nothing oRcp yields False.
-        Dim bRet As Boolean = Nothing
-        Dim sLocalProtocol As String = ""
+        Dim bRet As Boolean = False
+        Dim sRemoteProtocol As String = ""
 
         If (oRcp Is Nothing) Then
             Return bRet
@@ -326,8 +325,8 @@ Partial Public Class ctlTcpRcp
                 Me.m_oRcpDispatcher = Nothing
             End If
             ' Handlers supply the remote protocol name for the log line below.
-            RaiseEvent evGetRcpRemoteProtocol(Me, sLocalProtocol)
-            AccVbLib.AccVbLib.LogMgr.LogMsg(Me, "TCP[" & m_lIdx & "].Dispatcher: Protocol module '" & m_oRcp.Protocol & "' will handle data from " & sLocalProtocol & "(" & Me.RemoteIP & ").", cLogMgr.LOG_ENTRY_TYPE.ET_OutboundSmallControl)
+            RaiseEvent evGetRcpRemoteProtocol(Me, sRemoteProtocol)
+            AccVbLib.AccVbLib.LogMgr.LogMsg(Me, "TCP[" & m_lIdx & "].Dispatcher: Protocol module '" & m_oRcp.Protocol & "' will handle data from " & sRemoteProtocol & "(" & Me.RemoteIP & ").", cLogMgr.LOG_ENTRY_TYPE.ET_OutboundSmallControl)
         Else
             If (m_oRcp Is Nothing) Then
                 AccVbLib.AccVbLib.LogMgr.LogMsg(Me, "TCP[" & m_lIdx & "].Dispatcher: Protocol module '" & oRcp.Protocol & "' would like to handle data from this connection, but connection was terminated already.", cLogMgr.LOG_ENTRY_TYPE.ET_ProgrammingError)
@@ -516,7 +515,7 @@ Partial Public Class ctlTcpRcp
         End Try
     End Sub
     Private Sub ConnectedHandler(sender As Object)
-        Dim bHandled As Boolean = Nothing
+        Dim bHandled As Boolean = False
 
         ' Clears the close info of any previous connection on this slot.
         m_sCloseInfo = Nothing
@@ -660,7 +659,7 @@ Partial Public Class ctlTcpRcp
 
 #Region "Display events and status on label"
     Private Sub labStatus_Click(sender As Object, e As System.EventArgs) Handles labStatus.Click
-        AccVbLib.AccVbLib.AccVb_TextDisplay(labStatus.Text, "RCP status for TCP[" & m_lIdx & "]", 10, -36, 500, cnstMaxLenReceivedDataInStatus, True, 0D)
+        AccVbLib.AccVbLib.AccVb_TextDisplay(labStatus.Text, "RCP status for TCP[" & m_lIdx & "]", 10, -36, 500, 100, True, 0D)
     End Sub
     Private Sub Me_evTimer(ByRef eTimerType As AccVbLib.frmTimerMgr.TIMER_TYPE, ByRef dblTimerValue As Double) Handles Me.evTimer
         ' Checked on every tick, so a socket in error status is closed within about one timer

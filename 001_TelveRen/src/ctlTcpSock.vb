@@ -844,17 +844,16 @@ Public Class ctlTcpSock
             Return
         End If
 
-        Dim iReceivedPacketSize As Integer = aby.Length
         m_i64RcvBytes += aby.Length
         m_i64RcvPackets += 1
 
         If m_aes IsNot Nothing Then
             Static lngWaitingBytes As Integer = 0
-            Static lngBytes() As Byte = {}
+            Static abyCollected() As Byte = {}
             Static aesOfCache As cAesManager = Nothing
             If aesOfCache IsNot m_aes Then ' a new connection or key: what the old stream left is void
                 lngWaitingBytes = 0
-                lngBytes = {}
+                abyCollected = {}
                 aesOfCache = m_aes
             End If
             Dim aby2() As Byte
@@ -863,13 +862,13 @@ Public Class ctlTcpSock
             Dim lngInputBufferPosition As Integer
             Dim lngOutputBufferPosition As Integer
 
-            lngOutputBufferPosition = lngBytes.Length ' first free space in colecting byte array
-            ReDim Preserve lngBytes(lngOutputBufferPosition + aby.Length - 1)
-            aby.CopyTo(lngBytes, lngOutputBufferPosition)
+            lngOutputBufferPosition = abyCollected.Length ' first free space in colecting byte array
+            ReDim Preserve abyCollected(lngOutputBufferPosition + aby.Length - 1)
+            aby.CopyTo(abyCollected, lngOutputBufferPosition)
             aby = {}
             lngInputBufferPosition = 0 ' next first byte of declining byte collection
 
-            While (lngInputBufferPosition + lngWaitingBytes <= lngBytes.Length)
+            While (lngInputBufferPosition + lngWaitingBytes <= abyCollected.Length)
 
                 If lngWaitingBytes < 0 Then
                     RaiseEvent evTcpError(Me, "ReceiveHandler.AesDecode: BytesToRead is " & lngWaitingBytes)
@@ -878,10 +877,10 @@ Public Class ctlTcpSock
                 End If
 
                 If lngWaitingBytes > 0 Then
-                    ' extract next decypherable byte-array from lngBytes
+                    ' extract next decypherable byte-array from abyCollected
                     ReDim aby2(lngWaitingBytes - 1)
 
-                    Array.Copy(lngBytes, lngInputBufferPosition, aby2, 0, lngWaitingBytes)
+                    Array.Copy(abyCollected, lngInputBufferPosition, aby2, 0, lngWaitingBytes)
                     lngInputBufferPosition = lngInputBufferPosition + lngWaitingBytes ' move to next packet starting point
 
                     aby2 = m_aes.Decrypt(aby2)
@@ -897,8 +896,8 @@ Public Class ctlTcpSock
                     End If
                 End If
 
-                If lngBytes.Length - lngInputBufferPosition >= 4 Then
-                    lngWaitingBytes = BitConverter.ToInt32(lngBytes, lngInputBufferPosition)
+                If abyCollected.Length - lngInputBufferPosition >= 4 Then
+                    lngWaitingBytes = BitConverter.ToInt32(abyCollected, lngInputBufferPosition)
 
                     If lngWaitingBytes < 1 Then
                         RaiseEvent evTcpError(Me, "ReceiveHandler.AesDecode: Invalid value " & lngWaitingBytes & " received for BytesToRead")
@@ -913,10 +912,10 @@ Public Class ctlTcpSock
                 End If
             End While
 
-            ReDim aby2(lngBytes.Length - lngInputBufferPosition - 1)
-            Array.Copy(lngBytes, lngInputBufferPosition, aby2, 0, lngBytes.Length - lngInputBufferPosition)
-            lngBytes = aby2
-            RaiseEvent evAesDecoderStatus(Me, lngPacketsDecoded, lngBytesDecoded, lngBytes.Length, lngWaitingBytes)
+            ReDim aby2(abyCollected.Length - lngInputBufferPosition - 1)
+            Array.Copy(abyCollected, lngInputBufferPosition, aby2, 0, abyCollected.Length - lngInputBufferPosition)
+            abyCollected = aby2
+            RaiseEvent evAesDecoderStatus(Me, lngPacketsDecoded, lngBytesDecoded, abyCollected.Length, lngWaitingBytes)
             ' no DoEvents here
         End If ' m_aes isNot Nothing
 
@@ -945,8 +944,7 @@ Public Class ctlTcpSock
 
         If ex IsNot Nothing Then
             If Len(sMsg) Then sMsg = sMsg & " - "
-            Dim t As Type = ex.GetType
-            If t Is GetType(SocketException) Then
+            If ex.GetType Is GetType(SocketException) Then
                 Dim tsex As SocketException = CType(ex, SocketException)
                 sMsg = sMsg & "Error " & tsex.ErrorCode & ": "
                 Select Case tsex.ErrorCode
@@ -1099,13 +1097,13 @@ Public Class ctlTcpSock
         RaiseEvent evDnsResultRemote(sender, eDnsStatus, sIpa, sDnsName)
     End Sub
 
-    Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles timBlockingTime.Tick
+    Private Sub timBlockingTime_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles timBlockingTime.Tick
         timBlockingTime.Stop()
         pbStatus.BackColor = Color.White
         m_bBlockingTime = False
     End Sub
 
-    Private Sub ctlTcp_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub ctlTcpSock_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         StatusHandler(TCP_SOCKET_STATUS.TSS_IDLE)
     End Sub
 
@@ -1115,50 +1113,50 @@ Public Class ctlTcpSock
     End Sub
 
     Private Sub labStatus_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles labStatus.Click, labLocalAddress.Click, labRemoteAddress.Click
-        Dim sRA As String ' remote address
-        Dim sLA As String ' local address
+        Dim sFromAddress As String
+        Dim sToAddress As String
 
         If IsTcpSvr Then
-            sLA = FormatCepDescription(LocalCep, LocalCepError, ctlDnsLocal.GetHostName)
-            sRA = FormatCepDescription(RemoteCep, RemoteCepError, ctlDnsRemote.GetHostName)
+            sToAddress = FormatCepDescription(LocalCep, LocalCepError, ctlDnsLocal.GetHostName)
+            sFromAddress = FormatCepDescription(RemoteCep, RemoteCepError, ctlDnsRemote.GetHostName)
         Else
-            sLA = FormatCepDescription(RemoteCep, RemoteCepError, ctlDnsRemote.GetHostName)
-            sRA = FormatCepDescription(LocalCep, LocalCepError, ctlDnsLocal.GetHostName)
+            sToAddress = FormatCepDescription(RemoteCep, RemoteCepError, ctlDnsRemote.GetHostName)
+            sFromAddress = FormatCepDescription(LocalCep, LocalCepError, ctlDnsLocal.GetHostName)
         End If
-        Dim rtb As New System.Text.StringBuilder
-        rtb.AppendLine("TCP/IP connection on " & Environment.MachineName & " at " & Now.ToString("dd.MM.yyyy HH:mm:ss"))
-        rtb.AppendLine("  from " & sRA)
-        rtb.AppendLine("    to " & sLA & ":")
-        rtb.AppendLine("")
-        rtb.AppendLine(labStatus.Text)
-        rtb.AppendLine("  " & m_i64SndBytes & " bytes sent in " & m_i64SndPackets & " packets")
-        rtb.AppendLine("  " & m_i64RcvBytes & " bytes received " & m_i64RcvPackets & " packets")
-        rtb.AppendLine("")
+        Dim sb As New System.Text.StringBuilder
+        sb.AppendLine("TCP/IP connection on " & Environment.MachineName & " at " & Now.ToString("dd.MM.yyyy HH:mm:ss"))
+        sb.AppendLine("  from " & sFromAddress)
+        sb.AppendLine("    to " & sToAddress & ":")
+        sb.AppendLine("")
+        sb.AppendLine(labStatus.Text)
+        sb.AppendLine("  " & m_i64SndBytes & " bytes sent in " & m_i64SndPackets & " packets")
+        sb.AppendLine("  " & m_i64RcvBytes & " bytes received " & m_i64RcvPackets & " packets")
+        sb.AppendLine("")
         If m_i64FirstByteSent <> 0 Then
-            rtb.AppendLine("First byte sent: " & DAT_i64ToDateTime(m_i64FirstByteSent).ToString("HH:mm:ss.fff"))
-            rtb.AppendLine("")
+            sb.AppendLine("First byte sent: " & DAT_i64ToDateTime(m_i64FirstByteSent).ToString("HH:mm:ss.fff"))
+            sb.AppendLine("")
         End If
         If m_i64LastByteSent <> 0 Then
-            rtb.AppendLine("Last byte sent: " & DAT_i64ToDateTime(m_i64LastByteSent).ToString("HH:mm:ss.fff"))
-            rtb.AppendLine("")
+            sb.AppendLine("Last byte sent: " & DAT_i64ToDateTime(m_i64LastByteSent).ToString("HH:mm:ss.fff"))
+            sb.AppendLine("")
         End If
         If m_i64FirstByteReceived <> 0 Then
-            rtb.AppendLine("First byte received: " & DAT_i64ToDateTime(m_i64FirstByteReceived).ToString("HH:mm:ss.fff"))
-            rtb.AppendLine("")
+            sb.AppendLine("First byte received: " & DAT_i64ToDateTime(m_i64FirstByteReceived).ToString("HH:mm:ss.fff"))
+            sb.AppendLine("")
         End If
         If m_i64LastByteReceived <> 0 Then
-            rtb.AppendLine("Last byte received: " & DAT_i64ToDateTime(m_i64LastByteReceived).ToString("HH:mm:ss.fff"))
-            rtb.AppendLine("")
+            sb.AppendLine("Last byte received: " & DAT_i64ToDateTime(m_i64LastByteReceived).ToString("HH:mm:ss.fff"))
+            sb.AppendLine("")
         End If
 
-        If IsConnected Then rtb.AppendLine("- connection is connected")
-        If IsEncrypted Then rtb.AppendLine("- connection is encrypted §")
-        If IsTcpSvr Then rtb.AppendLine("- local socket is the TCP server <--")
-        If Len(m_sLocalCepError) Then rtb.AppendLine("Local CEP: " & m_sLocalCepError)
-        If Len(m_sRemoteCepError) Then rtb.AppendLine("Remote CEP: " & m_sRemoteCepError)
-        rtb.AppendLine("Status of local DNS query: " & LocalHostNameStatus.ToString.Substring(4))
-        rtb.AppendLine("Status of remote DNS query: " & RemoteHostNameStatus.ToString.Substring(4))
-        Dim frmPopup As frmPopupMsg = AccVb_TextDisplay(rtb.ToString, "TCP/IP socket status", 10, -36, 640, 320, True, 0D)
+        If IsConnected Then sb.AppendLine("- connection is connected")
+        If IsEncrypted Then sb.AppendLine("- connection is encrypted §")
+        If IsTcpSvr Then sb.AppendLine("- local socket is the TCP server <--")
+        If Len(m_sLocalCepError) Then sb.AppendLine("Local CEP: " & m_sLocalCepError)
+        If Len(m_sRemoteCepError) Then sb.AppendLine("Remote CEP: " & m_sRemoteCepError)
+        sb.AppendLine("Status of local DNS query: " & LocalHostNameStatus.ToString.Substring(4))
+        sb.AppendLine("Status of remote DNS query: " & RemoteHostNameStatus.ToString.Substring(4))
+        Dim frmPopup As frmPopupMsg = AccVb_TextDisplay(sb.ToString, "TCP/IP socket status", 10, -36, 640, 320, True, 0D)
         frmPopup.rtb.Font = New System.Drawing.Font(System.Drawing.FontFamily.GenericMonospace, 10)
     End Sub
 
@@ -1193,8 +1191,8 @@ Public Class ctlTcpSock
             Return Nothing
         End If
 
-        Dim iplocaladdress As IPAddress = New IPAddress(0)
-        Dim bParseResult As Boolean = IPAddress.TryParse(sHostNameOrAddress, iplocaladdress)
+        Dim ipa As IPAddress = New IPAddress(0)
+        Dim bParseResult As Boolean = IPAddress.TryParse(sHostNameOrAddress, ipa)
         If bParseResult = False Then
             ' sHostNameOrAddress isn't an IP-address, but a DNS name or what it should be
 
@@ -1211,7 +1209,7 @@ Public Class ctlTcpSock
                             sbHostAddresses.Append(";")
                         Else
                             bAddressFound = True
-                            iplocaladdress = hostaddr
+                            ipa = hostaddr
                         End If
 
                         sbHostAddresses.Append(hostaddr.ToString)
@@ -1235,7 +1233,7 @@ Public Class ctlTcpSock
 
         End If
 
-        Return New IPEndPoint(iplocaladdress, lngPort)
+        Return New IPEndPoint(ipa, lngPort)
 
     End Function
 
