@@ -75,8 +75,6 @@ Public Class cClntHttp
 						   Optional sUserAgent As String = Nothing, Optional sContentType As String = Nothing, Optional sReferer As String = Nothing)
 		Dim cso As CertificateOverride
 		Dim uriBase As Uri
-		Dim iarReq As IAsyncResult
-		Dim iarRsp As IAsyncResult
 		Dim ex As Exception
 
 		' An empty address returns silently and raises no event.
@@ -119,11 +117,11 @@ Public Class cClntHttp
 			If Len(sPostData) Then
 				m_hwRequest.Method = "POST"
 				m_sPostData = sPostData
-				iarReq = m_hwRequest.BeginGetRequestStream(AddressOf GetRequestStreamCallback, m_hwRequest)
+				m_hwRequest.BeginGetRequestStream(AddressOf GetRequestStreamCallback, m_hwRequest)
 			Else
 				m_sPostData = ""
 				m_hwRequest.Method = "GET"
-				iarRsp = m_hwRequest.BeginGetResponse(AddressOf GetResponseCallback, m_hwRequest)
+				m_hwRequest.BeginGetResponse(AddressOf GetResponseCallback, m_hwRequest)
 			End If
 		Catch ex
 			' This runs directly, so a synchronous failure raises evError on the calling thread
@@ -149,7 +147,6 @@ Public Class cClntHttp
 	'callback for get requeststream thread
 	Private Sub GetRequestStreamCallback(asynchronousResult As IAsyncResult)
 		Dim reqHttp As HttpWebRequest = asynchronousResult.AsyncState
-		Dim iarRspStream As IAsyncResult
 		Try
 			Dim reqStream As Stream = reqHttp.EndGetRequestStream(asynchronousResult)
 			' Read at callback time, so this is the body from the most recent SendHttpReq call.
@@ -163,7 +160,7 @@ Public Class cClntHttp
 			reqStream.Close()
 
 			' The response is requested only after closing the stream, which completes the body.
-			iarRspStream = reqHttp.BeginGetResponse(AddressOf GetResponseCallback, reqHttp)
+			reqHttp.BeginGetResponse(AddressOf GetResponseCallback, reqHttp)
 		Catch ex As Exception
 			' A refused or dropped connection is raised as evError, as in GetResponseCallback.
 			If AccVb_AppStatus = APPSTATUS.RUNNING Then
@@ -222,7 +219,6 @@ Public Class cClntHttp
 		Dim aBytes As Byte()
 
 		Try
-			ReDim oAsync(1)
 			oAsync = CType(state, Object())
 			aHttpRsp = CType(oAsync(0), HttpWebResponse)
 			aBytes = CType(oAsync(1), Byte())
@@ -236,9 +232,9 @@ Public Class cClntHttp
 	End Sub
 
 	'thread save fireing of the error events to the callers
-	Private Sub FireErrorOnCallThread(Exception As Object)
+	Private Sub FireErrorOnCallThread(state As Object)
 		' Takes Object so it matches the Post callback signature and can also be called directly.
-		Dim ex As Exception = CType(Exception, Exception)
+		Dim ex As Exception = CType(state, Exception)
 
 		RaiseEvent evError(Me.GetType.Name & ".FireErrorOnCallThread: " & ex.ToString)
 	End Sub

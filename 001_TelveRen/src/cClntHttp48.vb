@@ -70,8 +70,6 @@ Public Class cClntHttp48
 						   Optional sUserAgent As String = Nothing, Optional sContentType As String = Nothing, Optional sReferer As String = Nothing, Optional spt As SecurityProtocolType = SecurityProtocolType.SystemDefault)
 		Dim uriBase As Uri
 		Dim uriReq As Uri
-		Dim iarReq As IAsyncResult
-		Dim iarRsp As IAsyncResult
 		Dim ex As Exception
 
 		' An empty address returns silently and raises no event.
@@ -110,11 +108,11 @@ Public Class cClntHttp48
 			If Len(sPostData) Then
 				m_hwRequest.Method = "POST"
 				m_sPostData = sPostData
-				iarReq = m_hwRequest.BeginGetRequestStream(AddressOf GetRequestStreamCallback, m_hwRequest)
+				m_hwRequest.BeginGetRequestStream(AddressOf GetRequestStreamCallback, m_hwRequest)
 			Else
 				m_sPostData = ""
 				m_hwRequest.Method = "GET"
-				iarRsp = m_hwRequest.BeginGetResponse(AddressOf GetResponseCallback, m_hwRequest)
+				m_hwRequest.BeginGetResponse(AddressOf GetResponseCallback, m_hwRequest)
 			End If
 		Catch ex
 			' Runs directly, so a synchronous failure raises evError on the calling thread.
@@ -126,7 +124,6 @@ Public Class cClntHttp48
 	'callback for get requeststream thread
 	Private Sub GetRequestStreamCallback(asynchronousResult As IAsyncResult)
 		Dim reqHttp As HttpWebRequest = asynchronousResult.AsyncState
-		Dim iarRspStream As IAsyncResult
 		Try
 			Dim reqStream As Stream = reqHttp.EndGetRequestStream(asynchronousResult)
 			' Read at callback time, so this is the body from the most recent SendHttpReq call.
@@ -140,7 +137,7 @@ Public Class cClntHttp48
 			reqStream.Close()
 
 			' The response is requested only after closing the stream, which completes the body.
-			iarRspStream = reqHttp.BeginGetResponse(AddressOf GetResponseCallback, reqHttp)
+			reqHttp.BeginGetResponse(AddressOf GetResponseCallback, reqHttp)
 		Catch ex As Exception
 			' A refused or dropped connection is raised as evError, as in GetResponseCallback.
 			If AccVb_AppStatus = APPSTATUS.RUNNING Then
@@ -155,15 +152,13 @@ Public Class cClntHttp48
 		Dim aMs As MemoryStream
 		Dim aBytes As Byte()
 		Dim aHttpReq As HttpWebRequest
-		Dim aResponse As WebResponse
 		Dim aHttpRsp As HttpWebResponse
 		Dim oAsync(1) As Object
 		Dim sCookie As String
 
 		Try
 			aHttpReq = asynchronousResult.AsyncState
-			aResponse = aHttpReq.GetResponse
-			aHttpRsp = aResponse
+			aHttpRsp = aHttpReq.GetResponse
 			sCookie = aHttpRsp.Headers.Get("Set-Cookie")
 			' Several Set-Cookie headers come back joined by commas. A response without Set-Cookie
 			' keeps the previous cookie.
@@ -181,7 +176,6 @@ Public Class cClntHttp48
 			oAsync(1) = aBytes
 			m_WFSC.Post(AddressOf FireEventOnCallThread, oAsync)
 		Catch Wexc As System.Net.WebException
-			Dim sRsp As String = Wexc.Status
 			' HTTP error statuses arrive here; their response is closed to release the connection.
 			' Both handlers post only while the application is running.
 			If Wexc.Response IsNot Nothing Then Wexc.Response.Close()
@@ -205,7 +199,6 @@ Public Class cClntHttp48
 		Dim iStep As Integer = 0
 
 		Try
-			ReDim oAsync(1)
 			iStep = 1
 			oAsync = CType(state, Object())
 			iStep = 2
@@ -224,8 +217,8 @@ Public Class cClntHttp48
 	End Sub
 
 	'thread save fireing of the error events to the callers
-	Private Sub FireErrorOnCallThread(Exception As Object)
-		Dim ex As Exception = CType(Exception, Exception)
+	Private Sub FireErrorOnCallThread(state As Object)
+		Dim ex As Exception = CType(state, Exception)
 
 		RaiseEvent evError(Me.GetType.Name & ".FireErrorOnCallThread: " & ex.ToString)
 	End Sub

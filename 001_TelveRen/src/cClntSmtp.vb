@@ -23,7 +23,7 @@ Public Class cClntSmtp
 #Region "Constructor and destructor"
     Public Sub New()
         Call InitializeComponent()
-        AccVbLib.AccVbLib.TimerMgr.Subscribe(CType(Me, AccVbLib.ITimer), AccVbLib.frmTimerMgr.TIMER_TYPE.TimerEveryneSecond)
+        AccVbLib.AccVbLib.TimerMgr.Subscribe(Me, AccVbLib.frmTimerMgr.TIMER_TYPE.TimerEveryneSecond)
     End Sub
 
 #End Region
@@ -200,26 +200,26 @@ Public Class cClntSmtp
 
     'TimerEvent
     Private Sub cClntSmtp_evTimer(ByRef eTimerType As AccVbLib.frmTimerMgr.TIMER_TYPE, ByRef dblTimerValue As Double) Handles MyBase.evTimer
-        Dim oMailMessage As cEmailTask
+        Dim oEmailTask As cEmailTask
         'Check queue
         If m_smtpmode <> cClntSmtp.eSMTPMODE.SMTPMODE_Idle Then Exit Sub
         'Nothing to do
         If m_qEmailTasks.Count = 0 Then Exit Sub
         'Pick next email from queue
-        oMailMessage = m_qEmailTasks.Dequeue()
-        If oMailMessage.SmtpMode = eSMTPMODE.SMTPMODE_CheckServer Then
+        oEmailTask = m_qEmailTasks.Dequeue()
+        If oEmailTask.SmtpMode = eSMTPMODE.SMTPMODE_CheckServer Then
             cbCheckServer.BackColor = Color.Yellow
             cbSendEmail.BackColor = SystemColors.ButtonFace
         End If
-        If oMailMessage.SmtpMode = eSMTPMODE.SMTPMODE_SendEmail Then
+        If oEmailTask.SmtpMode = eSMTPMODE.SMTPMODE_SendEmail Then
             cbCheckServer.BackColor = SystemColors.ButtonFace
             cbSendEmail.BackColor = Color.Yellow
         End If
-        m_oSmtp = oMailMessage.oSmtpClient
-        m_smtpmode = oMailMessage.SmtpMode
-        Call DisplayNewStatus("Send email with subject '" & oMailMessage.oMailMessage.Subject & "' to " & oMailMessage.oMailMessage.To.ToString & " in progress...")
+        m_oSmtp = oEmailTask.oSmtpClient
+        m_smtpmode = oEmailTask.SmtpMode
+        Call DisplayNewStatus("Send email with subject '" & oEmailTask.oMailMessage.Subject & "' to " & oEmailTask.oMailMessage.To.ToString & " in progress...")
 
-        If oMailMessage.oSmtpClient.EnableSsl Then
+        If oEmailTask.oSmtpClient.EnableSsl Then
             System.Net.ServicePointManager.SecurityProtocol = SecurityProtocolTypeSelector.GetSelectedSecurityProtcolType()
         End If
 
@@ -233,7 +233,7 @@ Public Class cClntSmtp
 
         Try
             'Send email
-            m_oSmtp.SendAsync(oMailMessage.oMailMessage, oMailMessage.SmtpMode)
+            m_oSmtp.SendAsync(oEmailTask.oMailMessage, oEmailTask.SmtpMode)
             labOpenTasks.Text = f_ml.GetText(172, "Bitte warten Sie, bis %0 Mails gesendet wurden", m_qEmailTasks.Count)
             progress.Progress(m_iMaxQueueLen - m_qEmailTasks.Count, m_iMaxQueueLen)
         Catch ex As Exception

@@ -235,7 +235,7 @@ Partial Public Class cRcpSvrHttp
         Dim iOfsStart As Integer
         Dim iOfsEnd As Integer
         Dim iOfsHTTP As Integer
-        Dim iLege As Integer
+        Dim iLen As Integer
         Dim sTmp As String
 
         ' InStr is 1-based, and the request must start with "GET " at position 1.
@@ -245,16 +245,16 @@ Partial Public Class cRcpSvrHttp
         If iOfsHTTP <= iOfsStart Then Exit Function
         iOfsEnd = InStr(iOfsHTTP, sData, vbCr)
         If iOfsEnd <= iOfsHTTP Then Exit Function
-        ' Example "GET /a.html HTTP/1.1"+CR: iOfsHTTP=12, the CR is at 21, so iLege=21-12-6=3 and
+        ' Example "GET /a.html HTTP/1.1"+CR: iOfsHTTP=12, the CR is at 21, so iLen=21-12-6=3 and
         ' the version is "1.1". Only versions 2 to 5 characters long pass.
-        iLege = iOfsEnd - iOfsHTTP - Len(cnstHttp)  ' leg mal vorsichtshalber > 1 fest, könnte z.B 1.0, mehr nicht...
-        If iLege <= 1 Or iLege >= 6 Then Exit Function
+        iLen = iOfsEnd - iOfsHTTP - Len(cnstHttp)  ' leg mal vorsichtshalber > 1 fest, könnte z.B 1.0, mehr nicht...
+        If iLen <= 1 Or iLen >= 6 Then Exit Function
         ' Side effect: SendHttpStatus echoes this version in its status line.
-        m_sHttpVer = sData.Substring(iOfsHTTP + Len(cnstHttp) - 1, iLege)
-        ' Drops the leading "/": in the same example iLege=12-1-4-1=6 and the path is "a.html".
+        m_sHttpVer = sData.Substring(iOfsHTTP + Len(cnstHttp) - 1, iLen)
+        ' Drops the leading "/": in the same example iLen=12-1-4-1=6 and the path is "a.html".
         ' "GET / HTTP/1.1" yields "", which becomes "index.html".
-        iLege = iOfsHTTP - iOfsStart - Len(cnstGet) - 1
-        sTmp = sData.Substring(iOfsStart + Len(cnstGet), iLege)
+        iLen = iOfsHTTP - iOfsStart - Len(cnstGet) - 1
+        sTmp = sData.Substring(iOfsStart + Len(cnstGet), iLen)
         ' A CR or LF inside the path means the match spans lines, so it is rejected.
         If InStr(sTmp, vbCr) = 0 And InStr(sTmp, vbLf) = 0 Then
             ' ist noch keine Zeile (CrLf) drin - wieder weg...

@@ -45,10 +45,10 @@ Public Class cRcpSvrMirror
 
         If Not bTcpIdentified Then
             ' Fragments pile up here until the identification check accepts the whole text.
-            Static sData2 As String = ""
+            Static sCache As String = ""
             ' Ich brauche eine vollständige Zeile, um zu sehen, ob das eins für mich ist
-            sData2 &= sData
-            bTcpIdentified = AccVb_IsThisForMe(sData2, p_sRemoteRcpEndpoint, p_sLocalRcpEndpoint, p_sLocalRcpEndpoint, "")
+            sCache &= sData
+            bTcpIdentified = AccVb_IsThisForMe(sCache, p_sRemoteRcpEndpoint, p_sLocalRcpEndpoint, p_sLocalRcpEndpoint, "")
             If bTcpIdentified Then
                 ' fein, das ist für mich
                 bThisIsForMe = True
@@ -59,8 +59,8 @@ Public Class cRcpSvrMirror
                     TcpDisableLogging()
                     ' Re-fed text takes the identified path, so the collected text is echoed as
                     ' well.
-                    EventhandlerTcpIncomingData(sData2, False)
-                    sData2 = ""
+                    EventhandlerTcpIncomingData(sCache, False)
+                    sCache = ""
                 Else
                     ErrorHandler("", f_ml.GetRow(98, "Konnte keine Protokolbestätigung schicken"))
                 End If
