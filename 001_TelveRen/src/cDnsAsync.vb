@@ -121,8 +121,7 @@ Public Class cDnsAsync
     bSeveralAddressesAvailable = False
     ipaReturned = Nothing
     Try
-      Dim aheHostAddresses(-1) As System.Net.IPAddress
-      aheHostAddresses = System.Net.Dns.EndGetHostAddresses(ar)
+      Dim aheHostAddresses() As System.Net.IPAddress = System.Net.Dns.EndGetHostAddresses(ar)
       For Each ipa In aheHostAddresses
         If ipa.AddressFamily = dnsdata.m_adrfam Then
           If bEntryFound = True Then

@@ -59,17 +59,17 @@ Public Class ctlDnsHostName
     End If
     ' These addresses are answered locally without DNS. The string comparison only matches these
     ' exact IPv4 texts.
-    If ipa.ToString = "0.0.0.0" Then
+    If ipa.ToString = cnstIpV4AddressAny Then
       m_i64CallCtr = m_i64CallCtr + 1
       Me.ResultHandler(ipa.ToString, "any", m_i64CallCtr, GETHOSTNAMESTAT.HNS_ZeroAddress)
       Return False
     End If
-    If ipa.ToString = "127.0.0.1" Then
+    If ipa.ToString = cnstIpV4AddressLocalHost Then
       m_i64CallCtr = m_i64CallCtr + 1
       Me.ResultHandler(ipa.ToString, "localhost", m_i64CallCtr, GETHOSTNAMESTAT.HNS_LocalHost)
       Return False
     End If
-    If ipa.ToString = "255.255.255.255" Then
+    If ipa.ToString = cnstIpV4AddressLimitedBroadcast Then
       m_i64CallCtr = m_i64CallCtr + 1
       Me.ResultHandler(ipa.ToString, "broadcast", m_i64CallCtr, GETHOSTNAMESTAT.HNS_LocalBroadcast)
       Return False
@@ -159,10 +159,10 @@ Public Class ctlDnsHostName
     ' If the AsyncState cast fails, the index stays 0 and ResultHandler ignores the error result.
     i64ResultIdx = 0
     Try
-      Dim comcallInfo As MyAsyncCallData = CType(ar.AsyncState, MyAsyncCallData)
-      sRequestedHostNameOrIpa = comcallInfo.GetRequestedIpa
-      i64ResultIdx = comcallInfo.GetCallIdx
-      sHostName = ((System.Net.Dns.EndGetHostEntry(ar)).HostName)
+      Dim oCallData As MyAsyncCallData = CType(ar.AsyncState, MyAsyncCallData)
+      sRequestedHostNameOrIpa = oCallData.GetRequestedIpa
+      i64ResultIdx = oCallData.GetCallIdx
+      sHostName = System.Net.Dns.EndGetHostEntry(ar).HostName
       stat = GETHOSTNAMESTAT.HNS_HostNameValid
     Catch socketExceptionErr As System.Net.Sockets.SocketException
       ' Error code 11001 is shown as an unknown host, not as a failure.

@@ -57,9 +57,9 @@ Public Class ctlUdpSock
     ''' Appends the first iBytesToCopy bytes of aby. A count of 0 leaves the buffer unchanged.
     ''' </summary>
     Public Sub AddData(aby() As Byte, iBytesToCopy As Integer)
-      Dim i0 As Integer = m_aby.Length
-      ReDim Preserve m_aby(i0 + iBytesToCopy - 1)
-      Array.Copy(aby, 0, m_aby, i0, iBytesToCopy)
+      Dim iOldLen As Integer = m_aby.Length
+      ReDim Preserve m_aby(iOldLen + iBytesToCopy - 1)
+      Array.Copy(aby, 0, m_aby, iOldLen, iBytesToCopy)
     End Sub
   End Class
 
@@ -115,7 +115,7 @@ Public Class ctlUdpSock
       ' Not an IP address - try to get number from DNS
       Try
         Dim bFound As Boolean = False
-        Dim bMults As Boolean = False
+        Dim bSeveral As Boolean = False
         Dim sbSuitable As New StringBuilder
         Dim ipEntries() As IPAddress = Dns.GetHostAddresses(sHostNameOrAddress)
         For Each ipE As IPAddress In ipEntries
@@ -123,7 +123,7 @@ Public Class ctlUdpSock
           ' addresses is reported as not found.
           If ipE.AddressFamily = Sockets.AddressFamily.InterNetwork Then
             If bFound Then
-              bMults = True
+              bSeveral = True
               sbSuitable.Append(";")
             Else
               bFound = True
@@ -137,7 +137,7 @@ Public Class ctlUdpSock
           pbStatus.BackColor = Drawing.Color.Red
           Return False
         End If
-        If bMults Then
+        If bSeveral Then
           labStatus.Text = "Multiple IP addresses available for '" & sHostNameOrAddress & "': " & sbSuitable.ToString & " - we are using the first one!"
         End If
       Catch ex As Exception
@@ -215,11 +215,11 @@ Public Class ctlUdpSock
     End If
     If m_ufGather Is Nothing AndAlso aby.Length <> 0 Then
       ' break into MTU-sized fragments
-      For i0 As Integer = 0 To aby.Length - 1 Step iMtu
-        Dim iToCopy As Integer = Math.Min(iMtu, aby.Length - i0)
+      For iOfs As Integer = 0 To aby.Length - 1 Step iMtu
+        Dim iToCopy As Integer = Math.Min(iMtu, aby.Length - iOfs)
 
         Dim abyFrag(0 To iToCopy - 1) As Byte
-        Array.Copy(aby, i0, abyFrag, 0, iToCopy)
+        Array.Copy(aby, iOfs, abyFrag, 0, iToCopy)
         Dim ufFrag As New cUdpFragment(abyFrag, iepTo, sHostNameOrAddress, bBroadcast)
         If ufFrag.aby.Length < iMtu Then
           ' possibly to be gathered with later data
@@ -228,7 +228,7 @@ Public Class ctlUdpSock
         Else
           m_qDataSnd.Enqueue(ufFrag)
         End If
-      Next i0
+      Next iOfs
     End If
 
     ' The timer keeps calling TrySend until the queue is empty. A gather buffer is only sent once
@@ -377,14 +377,14 @@ Public Class ctlUdpSock
     Dim uc As UdpClient = us.uc
 
     ' Complete the sending.
-    Dim i0 As Integer = 0
+    Dim iSent As Integer = 0
 
     Try
-      i0 = uc.EndSend(ar)
+      iSent = uc.EndSend(ar)
       ' Without a window handle there is no BeginInvoke. The completion event and counters for
       ' this packet are then skipped, though the busy flag is still cleared.
       If Me.IsHandleCreated Then
-        Me.BeginInvoke(New delegateSent(AddressOf SentHandler), i0, us)
+        Me.BeginInvoke(New delegateSent(AddressOf SentHandler), iSent, us)
       End If
     Catch ex As Exception
       If Me.IsHandleCreated Then
@@ -548,8 +548,8 @@ Public Class ctlUdpSock
     ' Drops the first four characters of the enum name before display.
     sb.AppendLine("Status of DNS query: " & RemoteHostNameStatus.ToString.Substring(4))
 
-    Dim tls As frmPopupMsg = AccVb_TextDisplay(sb.ToString, "UDP/IP socket status", 10, -36, 640, 240, True, 0D)
-    tls.rtb.Font = New Font(FontFamily.GenericMonospace, 10)
+    Dim frmPopup As frmPopupMsg = AccVb_TextDisplay(sb.ToString, "UDP/IP socket status", 10, -36, 640, 240, True, 0D)
+    frmPopup.rtb.Font = New Font(FontFamily.GenericMonospace, 10)
   End Sub
 
   Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
@@ -599,8 +599,7 @@ Public Class ctlUdpSock
         m_i64FirstByteSent = Now.Ticks
       End If
       m_i64LastByteSent = Now.Ticks
-      Dim ar As IAsyncResult =
-          m_us.uc.BeginSend(uf.aby, uf.aby.Length, m_us.iep, AddressOf SendCallback, m_us)
+      m_us.uc.BeginSend(uf.aby, uf.aby.Length, m_us.iep, AddressOf SendCallback, m_us)
       labLocalAddress.Text = "sorry, I don't know"
       labRemoteAddress.Text = m_us.iep.Address.ToString & ":" & m_us.iep.Port
       labDir.Text = "-->"
@@ -613,7 +612,7 @@ Public Class ctlUdpSock
         Case 10013 ' Permission denied
           ' 10013 is the Winsock access-denied code. It is only read as a missing broadcast flag
           ' when the literal limited-broadcast address was given.
-          If SckEx.ErrorCode = 10013 AndAlso uf.sHostname = "255.255.255.255" AndAlso Not m_us.uc.EnableBroadcast Then
+          If SckEx.ErrorCode = 10013 AndAlso uf.sHostname = cnstIpV4AddressLimitedBroadcast AndAlso Not m_us.uc.EnableBroadcast Then
             labStatus.Text = "Broadcast is not enabled!"
           Else
             labStatus.Text = "SocketException " & SckEx.ErrorCode & " at ctlUdpSock.Send.BeginSend(" & uf.aby.Length & " bytes --> " & uf.sHostname & ":" & m_us.iep.Port & "): " & SckEx.ToString

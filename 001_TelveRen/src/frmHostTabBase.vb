@@ -287,13 +287,13 @@ Public Class frmHostTabBase
 
   Public Function GetTcpPortByIpa(ByVal sIpa As String) As String
 
-    Dim sPwd As String
+    Dim sPort As String
 
-    sPwd = GetColEntryBySearch(sIpa, HTCOLS.HT_IPADDRESS, HTCOLS.HT_TCPPORT)
-    If Len(sPwd) = 0 Then
-      RaiseEvent evGetLocalPort(sPwd)
+    sPort = GetColEntryBySearch(sIpa, HTCOLS.HT_IPADDRESS, HTCOLS.HT_TCPPORT)
+    If Len(sPort) = 0 Then
+      RaiseEvent evGetLocalPort(sPort)
     End If
-    Return sPwd
+    Return sPort
 
   End Function
 
@@ -395,7 +395,7 @@ Public Class frmHostTabBase
     Dim sLanguageTag As String
     Dim lLangIdx As Integer
     Dim i As Integer
-    Dim aasArray() As String
+    Dim asColumns() As String
     Dim ex As Exception
 
     '---------------------------------------------------------------
@@ -446,10 +446,10 @@ Public Class frmHostTabBase
 
       'translate service tokens:
       For i = 1 To UBound(m_asServiceDefinitions)
-        aasArray = Split(m_asServiceDefinitions(i), vbTab)
+        asColumns = Split(m_asServiceDefinitions(i), vbTab)
         ' A definition line without this language column keeps its current name.
-        If aasArray.Length > lLangIdx Then
-          lbServices.Items(i - 1) = aasArray(lLangIdx)
+        If asColumns.Length > lLangIdx Then
+          lbServices.Items(i - 1) = asColumns(lLangIdx)
         End If
       Next
 
