@@ -111,11 +111,11 @@ Public Class cRcpClntBqaBase
                     bProcessed = False
             End Select
         Catch ex As Exception
-            Dim addr As String = ""
+            Dim sConnectionInfo As String = ""
             If Tcp IsNot Nothing Then
-                addr = "Connection index: " & Tcp.index & vbCr
+                sConnectionInfo = "Connection index: " & Tcp.index & vbCr
             End If
-            AccVb_Msg(Me, MSGLEVEL.MSG8_WARN, Me.GetType.ToString, ex.ToString, "?", Nothing, "Remote endpoint: " & RemoteRcpEndpointDescription & vbCr & addr & "Received RCP line: " & AccVb_Escaping(sLine), "", MSG_ACCEPTSTAT.MAS_NONE, True, True)
+            AccVb_Msg(Me, MSGLEVEL.MSG8_WARN, Me.GetType.ToString, ex.ToString, "?", Nothing, "Remote endpoint: " & RemoteRcpEndpointDescription & vbCr & sConnectionInfo & "Received RCP line: " & AccVb_Escaping(sLine), "", MSG_ACCEPTSTAT.MAS_NONE, True, True)
         End Try
         ' This runs on both paths, because the Catch does not rethrow.
         Call cObjectMgr.DisposeObj(oRcpLine)

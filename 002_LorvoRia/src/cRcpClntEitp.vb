@@ -81,8 +81,8 @@ Public Class cRcpClntEitp
         End If
 
         ' imglen is the length of the converted body string, counted in characters.
-        sHdr = "magic code=EBÜS Bildübertragung Start" & vbTab & "so=" & sSo & vbTab & "bq=" & sBq & vbTab & "time=" & sTc & vbTab & "type=" & eType & vbTab & "imglen=" & Len(sBuf) & vbCrLf
-        sMsg = sHdr & sBuf & "magic code=EBÜS Bildübertragung Ende" & vbCrLf
+        sHdr = cnstMcStart & vbTab & "so=" & sSo & vbTab & "bq=" & sBq & vbTab & "time=" & sTc & vbTab & "type=" & eType & vbTab & "imglen=" & Len(sBuf) & vbCrLf
+        sMsg = sHdr & sBuf & cnstMcEnd & vbCrLf
         If Not TcpSend(sMsg) Then
             p_losStatus(m_iMyStatusIdx) = "could not send img " & m_lImgCtrSent + 1
             ' The image sent before stays pending: its acknowledgement may still come.
