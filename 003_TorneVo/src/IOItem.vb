@@ -22,7 +22,7 @@ Public Class IOItem
         Me.m_IOText = ""
     End Sub
 
-    Public Shadows Property IOState() As STATE
+    Public Property IOState() As STATE
         Get
             Return Me.m_IOState
         End Get
@@ -31,7 +31,7 @@ Public Class IOItem
         End Set
     End Property
 
-    Public Shadows Property IOText() As String
+    Public Property IOText() As String
         Get
             Return Me.m_IOText
         End Get

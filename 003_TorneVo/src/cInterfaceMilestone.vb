@@ -217,14 +217,14 @@ Public Class cInterfaceMilestone
         End Try
         Select Case authtype
             Case MS_AUTHTYPE.WINDOWS_CREDENTIALS
-                Dim netcredenial = New System.Net.NetworkCredential(sUsr, sPwd)
-                VideoOS.Platform.SDK.Environment.AddServer(False, m_Uri, netcredenial, False)
+                Dim netCredential = New System.Net.NetworkCredential(sUsr, sPwd)
+                VideoOS.Platform.SDK.Environment.AddServer(False, m_Uri, netCredential, False)
             Case MS_AUTHTYPE.BASIC
                 Dim basicCredential = VideoOS.Platform.Login.Util.BuildCredentialCache(m_Uri, sUsr, sPwd, "Basic")
                 VideoOS.Platform.SDK.Environment.AddServer(False, m_Uri, basicCredential, False)
             Case MS_AUTHTYPE.LOCAL_WINDOWS_CREDENTIALS
-                Dim netcredenial As System.Net.NetworkCredential = System.Net.CredentialCache.DefaultNetworkCredentials
-                VideoOS.Platform.SDK.Environment.AddServer(False, m_Uri, netcredenial, False)
+                Dim netCredential As System.Net.NetworkCredential = System.Net.CredentialCache.DefaultNetworkCredentials
+                VideoOS.Platform.SDK.Environment.AddServer(False, m_Uri, netCredential, False)
         End Select
 
         Try
@@ -425,7 +425,6 @@ Public Class cInterfaceMilestone
         Dim ev As LiveContentEventArgs = TryCast(e, LiveContentEventArgs)
         Dim bSuccess As Boolean
         Dim sTc As String
-        Dim sBz As String
 
         If ev Is Nothing Then
             Return
@@ -433,12 +432,11 @@ Public Class cInterfaceMilestone
 
         'Fehler ??
         If IsNothing(ev.Exception) = False Then
-            AccVbLib.AccVbLib.LogMgr.LogMsg(Me, "m_MSLive_LiveContentEvent Live Bild empfangen Exception ist aufgetreten: " & ev.Exception.Message.ToString, 5)
+            AccVbLib.AccVbLib.LogMgr.LogMsg(Me, "m_MSLive_LiveContentEvent Live Bild empfangen Exception ist aufgetreten: " & ev.Exception.Message, 5)
 
             Return
         End If
         sTc = AccVbLib.DateAndTimeLib.DAT_GetCurrentTimeInCanonicFormat
-        sBz = DateTime.Now.ToString & "." & DateTime.Now.Millisecond.ToString
         bSuccess = False
 
         RaiseEvent evNewImg(sTc, m_MSLive.Width, m_MSLive.Height, LorvoRia.LorvoRiaGlobal.VIDEOWINTYP.VWT_LIVE, ev.LiveContent.Content, bSuccess)
@@ -451,9 +449,9 @@ Public Class cInterfaceMilestone
     ''' </summary>
     Private Function GetCamNames() As List(Of Item)
         Dim _list As New List(Of Item)
-        For Each m_MSCam As Item In Configuration.Instance.GetItemsByKind(Kind.Camera)
-            FillCamList(m_MSCam, _list)
-        Next m_MSCam
+        For Each camItem As Item In Configuration.Instance.GetItemsByKind(Kind.Camera)
+            FillCamList(camItem, _list)
+        Next camItem
         Return _list
     End Function
     ''' <summary>
@@ -463,33 +461,33 @@ Public Class cInterfaceMilestone
     ''' </summary>
     Public Sub CamCommand(ByVal oCam As Object, ByVal sCommand As String, ByVal Direction As CAM_DIRECTION)
         Dim command As Messaging.Message = New Messaging.Message("Control.PTZMoveCommand")
-        Dim m_MSFQID As Item
+        Dim camItem As Item
 
-        m_MSFQID = TryCast(oCam, Item)
-        If m_MSFQID Is Nothing Then
+        camItem = TryCast(oCam, Item)
+        If camItem Is Nothing Then
             Return
         End If
 
         Select Case sCommand
             Case "Left"
                 command.Data = sCommand
-                EnvironmentManager.Instance.SendMessage(command, m_MSFQID.FQID)
+                EnvironmentManager.Instance.SendMessage(command, camItem.FQID)
             Case "Right"
                 command.Data = sCommand
-                EnvironmentManager.Instance.SendMessage(command, m_MSFQID.FQID)
+                EnvironmentManager.Instance.SendMessage(command, camItem.FQID)
             Case "Up"
                 command.Data = sCommand
-                EnvironmentManager.Instance.SendMessage(command, m_MSFQID.FQID)
+                EnvironmentManager.Instance.SendMessage(command, camItem.FQID)
             Case "Down"
                 command.Data = sCommand
-                EnvironmentManager.Instance.SendMessage(command, m_MSFQID.FQID)
+                EnvironmentManager.Instance.SendMessage(command, camItem.FQID)
             Case "ZoomIn"
                 Me.ZoomIn(oCam)
             Case "ZoomOut"
                 Me.ZoomOut(oCam)
             Case "Home"
                 command.Data = sCommand
-                EnvironmentManager.Instance.SendMessage(command, m_MSFQID.FQID)
+                EnvironmentManager.Instance.SendMessage(command, camItem.FQID)
         End Select
 
     End Sub
@@ -501,11 +499,11 @@ Public Class cInterfaceMilestone
     ''' without a check.
     ''' </summary>
     Public Sub ZoomIn(ByVal oCam As Object)
-        Dim m_MSFQID As Item
+        Dim camItem As Item
         Dim getCoord As New VideoOS.Platform.Messaging.Message("Control.PTZGetAbsoluteRequest")
         Dim setCoord As New VideoOS.Platform.Messaging.Message("Control.PTZMoveAbsoluteCommand")
-        m_MSFQID = TryCast(oCam, Item)
-        Dim returnMessages As Collections.ObjectModel.Collection(Of Object) = VideoOS.Platform.EnvironmentManager.Instance.SendMessage(getCoord, m_MSFQID.FQID)
+        camItem = TryCast(oCam, Item)
+        Dim returnMessages As Collections.ObjectModel.Collection(Of Object) = VideoOS.Platform.EnvironmentManager.Instance.SendMessage(getCoord, camItem.FQID)
         Dim returnData As Messaging.PTZGetAbsoluteRequestData = CType(returnMessages.Item(0), Messaging.PTZGetAbsoluteRequestData)
         Dim sendData As Messaging.PTZMoveAbsoluteCommandData
 
@@ -517,18 +515,18 @@ Public Class cInterfaceMilestone
         sendData.Zoom = returnData.Zoom
 
         setCoord.Data = sendData
-        returnMessages = VideoOS.Platform.EnvironmentManager.Instance.SendMessage(setCoord, m_MSFQID.FQID)
+        returnMessages = VideoOS.Platform.EnvironmentManager.Instance.SendMessage(setCoord, camItem.FQID)
     End Sub
 
     ''' <summary>
     ''' Mirror of ZoomIn: 0.5 becomes 0.4, and a zoom of 0.0 or less is resent unchanged.
     ''' </summary>
     Public Sub ZoomOut(ByVal oCam As Object)
-        Dim m_MSFQID As Item
+        Dim camItem As Item
         Dim getCoord As New VideoOS.Platform.Messaging.Message("Control.PTZGetAbsoluteRequest")
         Dim setCoord As New VideoOS.Platform.Messaging.Message("Control.PTZMoveAbsoluteCommand")
-        m_MSFQID = TryCast(oCam, Item)
-        Dim returnMessages As Collections.ObjectModel.Collection(Of Object) = VideoOS.Platform.EnvironmentManager.Instance.SendMessage(getCoord, m_MSFQID.FQID)
+        camItem = TryCast(oCam, Item)
+        Dim returnMessages As Collections.ObjectModel.Collection(Of Object) = VideoOS.Platform.EnvironmentManager.Instance.SendMessage(getCoord, camItem.FQID)
         Dim returnData As Messaging.PTZGetAbsoluteRequestData = CType(returnMessages.Item(0), Messaging.PTZGetAbsoluteRequestData)
         Dim sendData As Messaging.PTZMoveAbsoluteCommandData
 
@@ -540,7 +538,7 @@ Public Class cInterfaceMilestone
         sendData.Zoom = returnData.Zoom
 
         setCoord.Data = sendData
-        returnMessages = VideoOS.Platform.EnvironmentManager.Instance.SendMessage(setCoord, m_MSFQID.FQID)
+        returnMessages = VideoOS.Platform.EnvironmentManager.Instance.SendMessage(setCoord, camItem.FQID)
 
     End Sub
 
@@ -550,16 +548,16 @@ Public Class cInterfaceMilestone
     ''' </summary>
     Public Sub MoveToPreset(ByVal oItem As Object)
         Dim command As Messaging.Message = New VideoOS.Platform.Messaging.Message("Control.TriggerCommand")
-        Dim m_MSFQID As Item
+        Dim camItem As Item
 
 
-        m_MSFQID = TryCast(oItem, Item)
+        camItem = TryCast(oItem, Item)
 
-        If m_MSFQID Is Nothing Then
+        If camItem Is Nothing Then
             Return
         End If
 
-        EnvironmentManager.Instance.SendMessage(command, m_MSFQID.FQID)
+        EnvironmentManager.Instance.SendMessage(command, camItem.FQID)
     End Sub
 
     Public Sub MoveCamLeft(ByVal oCam As Object)
@@ -589,11 +587,11 @@ Public Class cInterfaceMilestone
     ''' </summary>
     Public Sub StartCamMove(ByVal oCam As Object, ByVal Pan As Double, ByVal PanSpeed As Double, ByVal Tilt As Double, ByVal TiltSpeed As Double, ByVal Zoom As Double, ByVal ZoomSpeed As Double)
         Dim command As New VideoOS.Platform.Messaging.Message("Control.PTZMoveStartCommand")
-        Dim m_MSFQID As Item
+        Dim camItem As Item
         Dim response As System.Collections.ObjectModel.Collection(Of Object)
         Dim commandData As Messaging.PTZMoveStartCommandData2
 
-        m_MSFQID = TryCast(oCam, Item)
+        camItem = TryCast(oCam, Item)
         commandData.Pan = Pan
         commandData.PanSpeed = PanSpeed
         commandData.Tilt = Tilt
@@ -601,16 +599,16 @@ Public Class cInterfaceMilestone
         commandData.Zoom = Zoom
         commandData.ZoomSpeed = ZoomSpeed
         command.Data = commandData
-        response = VideoOS.Platform.EnvironmentManager.Instance.SendMessage(command, m_MSFQID.FQID)
+        response = VideoOS.Platform.EnvironmentManager.Instance.SendMessage(command, camItem.FQID)
     End Sub
 
     Public Sub StopCamMove(ByVal oCam As Object)
         Dim command As New VideoOS.Platform.Messaging.Message("Control.PTZMoveStopCommand")
-        Dim m_MSFQID As Item
+        Dim camItem As Item
         Dim response As System.Collections.ObjectModel.Collection(Of Object)
 
-        m_MSFQID = TryCast(oCam, Item)
-        response = VideoOS.Platform.EnvironmentManager.Instance.SendMessage(command, m_MSFQID.FQID)
+        camItem = TryCast(oCam, Item)
+        response = VideoOS.Platform.EnvironmentManager.Instance.SendMessage(command, camItem.FQID)
 
     End Sub
 
@@ -621,7 +619,7 @@ Public Class cInterfaceMilestone
     ''' items. The first item whose name equals the text exactly receives the command.
     ''' </summary>
     Public Sub ToggleOutput(ByVal CameraName As String, ByVal Output As Integer, ByVal State As Boolean)
-        Dim m_MsFQID As Item
+        Dim camItem As Item
         Dim strIOName As String
         Dim currIOItem As IOItem
         Dim getTextResult As String
@@ -646,8 +644,8 @@ Public Class cInterfaceMilestone
             listItems = VideoOS.Platform.Configuration.Instance.GetItemsBySearch("/", 1, 10, searchResult)
             listresult = getItemsWithStringInName(listItems.Item(1), currIOItem.IOText)
             If (listresult.Count > 0) Then
-                m_MsFQID = listresult.Item(0)
-                response = EnvironmentManager.Instance.SendMessage(command, m_MsFQID.FQID)
+                camItem = listresult.Item(0)
+                response = EnvironmentManager.Instance.SendMessage(command, camItem.FQID)
                 ' The local state is set right after sending, without waiting for the server's
                 ' output event.
                 If String.Compare(commandName, "Control.OutputActivate") = 0 Then
@@ -673,13 +671,13 @@ Public Class cInterfaceMilestone
     ''' PTZ.
     ''' </summary>
     Public Sub GetCamPos(ByVal oCam As Object, ByRef Pan As Double, ByRef Tilt As Double, ByRef Zoom As Double)
-        Dim m_MSFQID As Item
+        Dim camItem As Item
         Dim command As New VideoOS.Platform.Messaging.Message("Control.PTZGetAbsoluteRequest")
         Dim arrValue As System.Collections.ObjectModel.Collection(Of Object)
         Dim data As Messaging.PTZGetAbsoluteRequestData
 
-        m_MSFQID = TryCast(oCam, Item)
-        arrValue = EnvironmentManager.Instance.SendMessage(command, m_MSFQID.FQID)
+        camItem = TryCast(oCam, Item)
+        arrValue = EnvironmentManager.Instance.SendMessage(command, camItem.FQID)
         data = CType(arrValue.Item(0), Messaging.PTZGetAbsoluteRequestData)
         Pan = data.Pan
         Tilt = data.Tilt
@@ -689,18 +687,18 @@ Public Class cInterfaceMilestone
 
     Public Sub SetCamPos(ByVal oCam As Object, ByVal Pan As Double, ByVal Tilt As Double, ByVal Zoom As Double)
         Dim command As New VideoOS.Platform.Messaging.Message("Control.PTZMoveAbsoluteCommand")
-        Dim m_MSFQID As Item
+        Dim camItem As Item
         Dim response As System.Collections.ObjectModel.Collection(Of Object)
         Dim commandData As Messaging.PTZMoveAbsoluteCommandData
 
-        m_MSFQID = TryCast(oCam, Item)
+        camItem = TryCast(oCam, Item)
         commandData.Pan = Pan
         commandData.Tilt = Tilt
         commandData.Zoom = Zoom
         ' Fixed speed. Only the target position varies between calls.
         commandData.Speed = 1.0
         command.Data = commandData
-        response = EnvironmentManager.Instance.SendMessage(command, m_MSFQID.FQID)
+        response = EnvironmentManager.Instance.SendMessage(command, camItem.FQID)
     End Sub
 
 
@@ -779,7 +777,7 @@ Public Class cInterfaceMilestone
     End Sub
 
     Private Sub InitialisePCMicToSpeaker(ByVal Speaker As Item)
-        Dim m_ac As VideoOS.Platform.Data.IAudioRecorder
+        Dim oRecorder As VideoOS.Platform.Data.IAudioRecorder
         If Speaker.FQID.Kind <> Kind.Speaker Then
             Return
         End If
@@ -790,9 +788,9 @@ Public Class cInterfaceMilestone
         ' Setup recorder
         ' ---------------------------------
         ' Notice that several PC microphones can be initialised and started and stopped seperately
-        m_ac = VideoOS.Platform.ClientControl.Instance.GeneratePcAudioRecorder()
+        oRecorder = VideoOS.Platform.ClientControl.Instance.GeneratePcAudioRecorder()
 
-        m_MSOutgoingAudio.Init(m_ac)
+        m_MSOutgoingAudio.Init(oRecorder)
         m_MSOutgoingAudio.Connect(Speaker.FQID, 10000)
     End Sub
 
@@ -841,8 +839,7 @@ Public Class cInterfaceMilestone
 
     Public Function GetCompression() As Integer
 
-        Dim myCompression As Integer = m_MSLive.Compression
-        Return myCompression
+        Return m_MSLive.Compression
     End Function
 
     Public Sub SetCompression(ByVal Compression As Integer)
@@ -903,9 +900,9 @@ Public Class cInterfaceMilestone
 
     ' bis klar ist, wo die aufgezeichneten Bilder liegen, wird die "Playbackschwester" direkt aufgerufen
     Public Sub GetPlaybackImageWithDateTime(ByVal oCam As Object, ByVal ImageDateTime As DateTime)
-        Dim m_MSFQID As Item
+        Dim camItem As Item
 
-        m_MSFQID = TryCast(oCam, Item)
+        camItem = TryCast(oCam, Item)
 
         Dim command As Messaging.Message = New VideoOS.Platform.Messaging.Message("SmartClient.PlaybackCommand")
         Dim commandData As VideoOS.Platform.Messaging.PlaybackCommandData = New VideoOS.Platform.Messaging.PlaybackCommandData
@@ -920,9 +917,9 @@ Public Class cInterfaceMilestone
     End Sub
 
     Public Sub GetPlaybackImagePlayBwd(ByVal oCam As Object)
-        Dim m_MSFQID As Item
+        Dim camItem As Item
 
-        m_MSFQID = TryCast(oCam, Item)
+        camItem = TryCast(oCam, Item)
         Dim command As Messaging.Message = New VideoOS.Platform.Messaging.Message("SmartClient.PlaybackCommand")
 
         Dim commandData As VideoOS.Platform.Messaging.PlaybackCommandData = New VideoOS.Platform.Messaging.PlaybackCommandData
@@ -935,9 +932,9 @@ Public Class cInterfaceMilestone
     End Sub
 
     Public Sub GetPlaybackImageNext(ByVal oCam As Object)
-        Dim m_MSFQID As Item
+        Dim camItem As Item
 
-        m_MSFQID = TryCast(oCam, Item)
+        camItem = TryCast(oCam, Item)
         Dim command As Messaging.Message = New VideoOS.Platform.Messaging.Message("SmartClient.PlaybackCommand")
 
         Dim commandData As VideoOS.Platform.Messaging.PlaybackCommandData = New VideoOS.Platform.Messaging.PlaybackCommandData
@@ -949,9 +946,9 @@ Public Class cInterfaceMilestone
     End Sub
 
     Public Sub GetPlaybackImageStop(ByVal oCam As Object)
-        Dim m_MSFQID As Item
+        Dim camItem As Item
 
-        m_MSFQID = TryCast(oCam, Item)
+        camItem = TryCast(oCam, Item)
         Dim command As Messaging.Message = New VideoOS.Platform.Messaging.Message("SmartClient.PlaybackCommand")
 
         Dim commandData As VideoOS.Platform.Messaging.PlaybackCommandData = New VideoOS.Platform.Messaging.PlaybackCommandData
@@ -963,9 +960,9 @@ Public Class cInterfaceMilestone
 
 
     Public Sub GetPlaybackImagePrevious(ByVal oCam As Object)
-        Dim m_MSFQID As Item
+        Dim camItem As Item
 
-        m_MSFQID = TryCast(oCam, Item)
+        camItem = TryCast(oCam, Item)
         Dim command As Messaging.Message = New VideoOS.Platform.Messaging.Message("SmartClient.PlaybackCommand")
 
         Dim commandData As VideoOS.Platform.Messaging.PlaybackCommandData = New VideoOS.Platform.Messaging.PlaybackCommandData
@@ -977,9 +974,9 @@ Public Class cInterfaceMilestone
 
 
     Public Sub GetPlaybackImagePlay(ByVal oCam As Object)
-        Dim m_MSFQID As Item
+        Dim camItem As Item
 
-        m_MSFQID = TryCast(oCam, Item)
+        camItem = TryCast(oCam, Item)
         Dim command As Messaging.Message = New VideoOS.Platform.Messaging.Message("SmartClient.PlaybackCommand")
 
         Dim commandData As VideoOS.Platform.Messaging.PlaybackCommandData = New VideoOS.Platform.Messaging.PlaybackCommandData

@@ -132,7 +132,7 @@ Partial Friend Class frmMain
         m_oMSClient.Login(tbBqIpa.Text, tbBqUsr.Text, tbBqPwd.Text, ComboAuthType.SelectedIndex)
         ' Reads the command-line value again, not tbIOAdressList, so edits to that text box do not
         ' reach the I/O list.
-        m_oMSClient.FillIOList(AccVbLib.AccVb_CmdLineArgs.GetValue("ioaddresslist", "").ToString)
+        m_oMSClient.FillIOList(AccVbLib.AccVb_CmdLineArgs.GetValue("ioaddresslist", ""))
         ' Slots 0 to 8 are reset to -1, so m_OUT_State needs at least nine entries. The next
         ' output click then always starts with "close".
         m_OUT_State(0) = -1
@@ -146,20 +146,20 @@ Partial Friend Class frmMain
         m_OUT_State(8) = -1
 
         'fetch Kamera Id and I/O besides Name in IO List
-        Dim sIoCount As Integer
+        Dim iIoCount As Integer
 
         ' Right after connecting there is often no camera selected yet. The count is then 0 and no
         ' docount status is sent.
         If cmbBqCams.SelectedItem Is Nothing Then
-            sIoCount = 0
+            iIoCount = 0
         Else
-            sIoCount = m_oMSClient.GetIOCount(cmbBqCams.SelectedItem.ToString)
+            iIoCount = m_oMSClient.GetIOCount(cmbBqCams.SelectedItem.ToString)
         End If
 
-        If sIoCount > 0 Then
+        If iIoCount > 0 Then
 
-            Me.SendStatus("docount=" & sIoCount.ToString)
-            txtIOCount.Text = sIoCount.ToString
+            Me.SendStatus("docount=" & iIoCount.ToString)
+            txtIOCount.Text = iIoCount.ToString
         End If
 
 
@@ -210,12 +210,12 @@ Partial Friend Class frmMain
 
         ' SelectedItem is dereferenced without a check. This handler expects a camera to be
         ' selected.
-        Dim sIoCount As Integer = m_oMSClient.GetIOCount(cmbBqCams.SelectedItem.ToString)
+        Dim iIoCount As Integer = m_oMSClient.GetIOCount(cmbBqCams.SelectedItem.ToString)
 
-        If sIoCount > 0 Then
+        If iIoCount > 0 Then
 
-            Me.SendStatus("docount=" & sIoCount.ToString)
-            txtIOCount.Text = sIoCount.ToString
+            Me.SendStatus("docount=" & iIoCount.ToString)
+            txtIOCount.Text = iIoCount.ToString
         Else
             lbStatus.Items.Add("Keine I/O's in dem Parameter der IO Liste gefunden für Kamera: " & cmbBqCams.SelectedItem.ToString)
             LogMgr.LogMsg(Me, "Keine I/O's in dem Parameter der IO Liste gefunden für Kamera: " & cmbBqCams.SelectedItem.ToString, 2)
@@ -338,7 +338,7 @@ Partial Friend Class frmMain
 
         End If
 
-        lbStatus.Items.Add(sLine.ToString)
+        lbStatus.Items.Add(sLine)
 
         '
         ' Notification senden
@@ -447,7 +447,7 @@ Partial Friend Class frmMain
         Dim dZoomValue As Double
 
         ' Sends only if all three fields parse, so nothing moves on a bad entry.
-        If Double.TryParse(Me.txtPANAbsolutePosition.Text.ToString, dPanValue) AndAlso Double.TryParse(Me.txtTILTAbsolutePosition.Text.ToString, dTiltValue) AndAlso Double.TryParse(Me.txtZOOMAbsolutePosition.Text.ToString, dZoomValue) Then
+        If Double.TryParse(Me.txtPANAbsolutePosition.Text, dPanValue) AndAlso Double.TryParse(Me.txtTILTAbsolutePosition.Text, dTiltValue) AndAlso Double.TryParse(Me.txtZOOMAbsolutePosition.Text, dZoomValue) Then
             m_oMSClient.SetCamPos(cmbBqCams.SelectedItem, dPanValue, dTiltValue, dZoomValue)
         End If
 
@@ -462,12 +462,12 @@ Partial Friend Class frmMain
         Dim dZoomSpeed As Double
 
         ' TryParse leaves 0 for text that does not parse, so that axis gets no value or speed.
-        Double.TryParse(Me.txtPANValue.Text.ToString, dPanValue)
-        Double.TryParse(Me.txtPANSpeed.Text.ToString, dPanSpeed)
-        Double.TryParse(Me.txtTILTValue.Text.ToString, dTiltValue)
-        Double.TryParse(Me.txtTILTSpeed.Text.ToString, dTiltSpeed)
-        Double.TryParse(Me.txtZOOMValue.Text.ToString, dZoomValue)
-        Double.TryParse(Me.txtZOOMSpeed.Text.ToString, dZoomSpeed)
+        Double.TryParse(Me.txtPANValue.Text, dPanValue)
+        Double.TryParse(Me.txtPANSpeed.Text, dPanSpeed)
+        Double.TryParse(Me.txtTILTValue.Text, dTiltValue)
+        Double.TryParse(Me.txtTILTSpeed.Text, dTiltSpeed)
+        Double.TryParse(Me.txtZOOMValue.Text, dZoomValue)
+        Double.TryParse(Me.txtZOOMSpeed.Text, dZoomSpeed)
 
         m_oMSClient.StartCamMove(cmbBqCams.SelectedItem, dPanValue, dPanSpeed, dTiltValue, dTiltSpeed, dZoomValue, dZoomSpeed)
 
@@ -496,12 +496,12 @@ Partial Friend Class frmMain
             Me.txtZOOMValue.Text = "0"
             Me.txtZOOMSpeed.Text = "0"
 
-            Double.TryParse(Me.txtPANValue.Text.ToString, dPanValue)
-            Double.TryParse(Me.txtPANSpeed.Text.ToString, dPanSpeed)
-            Double.TryParse(Me.txtTILTValue.Text.ToString, dTiltValue)
-            Double.TryParse(Me.txtTILTSpeed.Text.ToString, dTiltSpeed)
-            Double.TryParse(Me.txtZOOMValue.Text.ToString, dZoomValue)
-            Double.TryParse(Me.txtZOOMSpeed.Text.ToString, dZoomSpeed)
+            Double.TryParse(Me.txtPANValue.Text, dPanValue)
+            Double.TryParse(Me.txtPANSpeed.Text, dPanSpeed)
+            Double.TryParse(Me.txtTILTValue.Text, dTiltValue)
+            Double.TryParse(Me.txtTILTSpeed.Text, dTiltSpeed)
+            Double.TryParse(Me.txtZOOMValue.Text, dZoomValue)
+            Double.TryParse(Me.txtZOOMSpeed.Text, dZoomSpeed)
 
             m_bMoveUp = True
             m_oMSClient.StartCamMove(cmbBqCams.SelectedItem, dPanValue, dPanSpeed, dTiltValue, dTiltSpeed, dZoomValue, dZoomSpeed)
@@ -528,12 +528,12 @@ Partial Friend Class frmMain
             Me.txtZOOMValue.Text = "0"
             Me.txtZOOMSpeed.Text = "0"
 
-            Double.TryParse(Me.txtPANValue.Text.ToString, dPanValue)
-            Double.TryParse(Me.txtPANSpeed.Text.ToString, dPanSpeed)
-            Double.TryParse(Me.txtTILTValue.Text.ToString, dTiltValue)
-            Double.TryParse(Me.txtTILTSpeed.Text.ToString, dTiltSpeed)
-            Double.TryParse(Me.txtZOOMValue.Text.ToString, dZoomValue)
-            Double.TryParse(Me.txtZOOMSpeed.Text.ToString, dZoomSpeed)
+            Double.TryParse(Me.txtPANValue.Text, dPanValue)
+            Double.TryParse(Me.txtPANSpeed.Text, dPanSpeed)
+            Double.TryParse(Me.txtTILTValue.Text, dTiltValue)
+            Double.TryParse(Me.txtTILTSpeed.Text, dTiltSpeed)
+            Double.TryParse(Me.txtZOOMValue.Text, dZoomValue)
+            Double.TryParse(Me.txtZOOMSpeed.Text, dZoomSpeed)
 
             m_bMoveDown = True
             m_oMSClient.StartCamMove(cmbBqCams.SelectedItem, dPanValue, dPanSpeed, dTiltValue, dTiltSpeed, dZoomValue, dZoomSpeed)
@@ -561,12 +561,12 @@ Partial Friend Class frmMain
             Me.txtZOOMValue.Text = "0"
             Me.txtZOOMSpeed.Text = "0"
 
-            Double.TryParse(Me.txtPANValue.Text.ToString, dPanValue)
-            Double.TryParse(Me.txtPANSpeed.Text.ToString, dPanSpeed)
-            Double.TryParse(Me.txtTILTValue.Text.ToString, dTiltValue)
-            Double.TryParse(Me.txtTILTSpeed.Text.ToString, dTiltSpeed)
-            Double.TryParse(Me.txtZOOMValue.Text.ToString, dZoomValue)
-            Double.TryParse(Me.txtZOOMSpeed.Text.ToString, dZoomSpeed)
+            Double.TryParse(Me.txtPANValue.Text, dPanValue)
+            Double.TryParse(Me.txtPANSpeed.Text, dPanSpeed)
+            Double.TryParse(Me.txtTILTValue.Text, dTiltValue)
+            Double.TryParse(Me.txtTILTSpeed.Text, dTiltSpeed)
+            Double.TryParse(Me.txtZOOMValue.Text, dZoomValue)
+            Double.TryParse(Me.txtZOOMSpeed.Text, dZoomSpeed)
 
             m_bMoveRight = True
             m_oMSClient.StartCamMove(cmbBqCams.SelectedItem, dPanValue, dPanSpeed, dTiltValue, dTiltSpeed, dZoomValue, dZoomSpeed)
@@ -594,12 +594,12 @@ Partial Friend Class frmMain
             Me.txtZOOMValue.Text = "0"
             Me.txtZOOMSpeed.Text = "0"
 
-            Double.TryParse(Me.txtPANValue.Text.ToString, dPanValue)
-            Double.TryParse(Me.txtPANSpeed.Text.ToString, dPanSpeed)
-            Double.TryParse(Me.txtTILTValue.Text.ToString, dTiltValue)
-            Double.TryParse(Me.txtTILTSpeed.Text.ToString, dTiltSpeed)
-            Double.TryParse(Me.txtZOOMValue.Text.ToString, dZoomValue)
-            Double.TryParse(Me.txtZOOMSpeed.Text.ToString, dZoomSpeed)
+            Double.TryParse(Me.txtPANValue.Text, dPanValue)
+            Double.TryParse(Me.txtPANSpeed.Text, dPanSpeed)
+            Double.TryParse(Me.txtTILTValue.Text, dTiltValue)
+            Double.TryParse(Me.txtTILTSpeed.Text, dTiltSpeed)
+            Double.TryParse(Me.txtZOOMValue.Text, dZoomValue)
+            Double.TryParse(Me.txtZOOMSpeed.Text, dZoomSpeed)
 
             m_bMoveLeft = True
             m_oMSClient.StartCamMove(cmbBqCams.SelectedItem, dPanValue, dPanSpeed, dTiltValue, dTiltSpeed, dZoomValue, dZoomSpeed)
@@ -626,12 +626,12 @@ Partial Friend Class frmMain
             Me.txtZOOMValue.Text = "1"
             Me.txtZOOMSpeed.Text = CStr(0.25)
 
-            Double.TryParse(Me.txtPANValue.Text.ToString, dPanValue)
-            Double.TryParse(Me.txtPANSpeed.Text.ToString, dPanSpeed)
-            Double.TryParse(Me.txtTILTValue.Text.ToString, dTiltValue)
-            Double.TryParse(Me.txtTILTSpeed.Text.ToString, dTiltSpeed)
-            Double.TryParse(Me.txtZOOMValue.Text.ToString, dZoomValue)
-            Double.TryParse(Me.txtZOOMSpeed.Text.ToString, dZoomSpeed)
+            Double.TryParse(Me.txtPANValue.Text, dPanValue)
+            Double.TryParse(Me.txtPANSpeed.Text, dPanSpeed)
+            Double.TryParse(Me.txtTILTValue.Text, dTiltValue)
+            Double.TryParse(Me.txtTILTSpeed.Text, dTiltSpeed)
+            Double.TryParse(Me.txtZOOMValue.Text, dZoomValue)
+            Double.TryParse(Me.txtZOOMSpeed.Text, dZoomSpeed)
 
             m_bMoveZoomIn = True
             m_oMSClient.StartCamMove(cmbBqCams.SelectedItem, dPanValue, dPanSpeed, dTiltValue, dTiltSpeed, dZoomValue, dZoomSpeed)
@@ -658,12 +658,12 @@ Partial Friend Class frmMain
             Me.txtZOOMValue.Text = "-1"
             Me.txtZOOMSpeed.Text = CStr(0.25)
 
-            Double.TryParse(Me.txtPANValue.Text.ToString, dPanValue)
-            Double.TryParse(Me.txtPANSpeed.Text.ToString, dPanSpeed)
-            Double.TryParse(Me.txtTILTValue.Text.ToString, dTiltValue)
-            Double.TryParse(Me.txtTILTSpeed.Text.ToString, dTiltSpeed)
-            Double.TryParse(Me.txtZOOMValue.Text.ToString, dZoomValue)
-            Double.TryParse(Me.txtZOOMSpeed.Text.ToString, dZoomSpeed)
+            Double.TryParse(Me.txtPANValue.Text, dPanValue)
+            Double.TryParse(Me.txtPANSpeed.Text, dPanSpeed)
+            Double.TryParse(Me.txtTILTValue.Text, dTiltValue)
+            Double.TryParse(Me.txtTILTSpeed.Text, dTiltSpeed)
+            Double.TryParse(Me.txtZOOMValue.Text, dZoomValue)
+            Double.TryParse(Me.txtZOOMSpeed.Text, dZoomSpeed)
 
             m_bMoveZoomOut = True
             m_oMSClient.StartCamMove(cmbBqCams.SelectedItem, dPanValue, dPanSpeed, dTiltValue, dTiltSpeed, dZoomValue, dZoomSpeed)
@@ -774,8 +774,6 @@ Partial Friend Class frmMain
     End Sub
 
     Private Sub btnSetCompression_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSetCompression.Click
-
-        Dim oitem As VideoOS.Platform.Item = TryCast(cmbBqCams.SelectedItem, VideoOS.Platform.Item)
 
         Dim iNewComp As Integer
         ' Unparseable text leaves 0, which the range check rejects. Only 1 to 100 reaches

@@ -42,20 +42,15 @@ Partial Friend Class frmMain
     End Sub
 
     Private Sub btnTCP_Click(sender As Object, e As EventArgs) Handles btnTCP.Click
-        Call AccVb_Display(CType(TcpMgr, Form), True, -30, -80, False)
+        Call AccVb_Display(TcpMgr, True, -30, -80, False)
 
     End Sub
 
     Private Sub btnLOG_Click(sender As Object, e As EventArgs) Handles btnLOG.Click
-        Call AccVb_Display(CType(a.LogView, Form), True, -30, -80, False)
+        Call AccVb_Display(sh_oApp.LogView, True, -30, -80, False)
     End Sub
 
     Private Sub GetDoState(OutputNbr As Int32)
-
-        Dim iState As Int32
-
-
-        iState = CInt(m_oMSClient.GetIOState(cmbBqCams.SelectedItem.ToString, OutputNbr))
 
         ' Següente clausola if per spedire lo stato atturale dell' Output da EBÜS all` BQA-Client:
 
@@ -93,8 +88,8 @@ Partial Friend Class frmMain
     Private Delegate Sub m_oMSClient_evInputChanged_Delegate(ByVal Input As String, ByVal State As IOItem.STATE)
 
     Sub m_oMSClient_InputChanged(ByVal Input As String, ByVal State As IOItem.STATE) Handles m_oMSClient.evInputChanged
-        Dim ID As String
-        Dim det As String
+        Dim sInputNbr As String
+        Dim sKey As String
         Dim io As IOItem
 
         ' The SDK may raise this event on another thread. Invoke runs the handler again on the UI
@@ -106,24 +101,23 @@ Partial Friend Class frmMain
         End If
         ' The loop does not stop at the first match, so every IO item with this text under the
         ' selected camera is handled.
-        For Each detx As KeyValuePair(Of String, IOItem) In m_oMSClient.IOList
-            io = detx.Value
-            det = detx.Key
+        For Each kvpIO As KeyValuePair(Of String, IOItem) In m_oMSClient.IOList
+            io = kvpIO.Value
+            sKey = kvpIO.Key
             If String.Compare(Input, io.IOText) = 0 Then
                 ' Only items whose key begins with the selected camera name count, so input
                 ' changes on other cameras are dropped.
-                If det.StartsWith(cmbBqCams.SelectedItem.ToString) Then
+                If sKey.StartsWith(cmbBqCams.SelectedItem.ToString) Then
                     ' Takes everything after "_L" as the input number. InStr is 1-based, so for
                     ' the key "Cam1_L3" it returns 5, and Substring(6, 7 - 5 - 1) yields "3". If
                     ' the key has no "_L", InStr gives 0 and the result is the key minus its first
                     ' character, which matches no Case and is ignored.
-                    ID = det.Substring(InStr(det, "_L") + 1, (det.Length - (InStr(det, "_L")) - 1))
-                    det = det.Substring(InStr(det, "_L") + 1, (det.Length - (InStr(det, "_L")) - 1))
+                    sInputNbr = sKey.Substring(InStr(sKey, "_L") + 1, (sKey.Length - (InStr(sKey, "_L")) - 1))
 
                     ' Only inputs 1 to 8 have a button. ACTIVE turns it yellow and sends
                     ' SignalNOn, INACTIVE turns it green and sends SignalNOff, and any other state
                     ' turns it gray and sends nothing.
-                    Select Case det
+                    Select Case sInputNbr
                         Case "1"
                             If State = IOItem.STATE.ACTIVE Then
                                 btnIN1.BackColor = Color.Yellow
@@ -221,15 +215,15 @@ Partial Friend Class frmMain
     End Sub
 
     Private Sub chbHistorical_CheckedChanged(sender As Object, e As EventArgs) Handles chbHistorical.CheckedChanged
-        Dim BoolResultAudioReceive As Boolean
-        Dim BoolResultAudioSend As Boolean
+        Dim bAudioReceive As Boolean
+        Dim bAudioSend As Boolean
 
         'pr¸ft ob derzeitiger Work-Status Live oder Playback ist und startet dementsprechend Requesting-Services
 
         If IsNothing(m_oMSClient) Then Return
         If chbHistorical.Checked Then
             m_oMSClient.LiveMode = False
-            EnvironmentManager.Instance.Mode = CType(3, Mode)
+            EnvironmentManager.Instance.Mode = Mode.ClientPlayback
             ' The live branch disposes the viewer, so it is initialized again each time playback
             ' is entered, before the camera is set and connected.
             Call ImageViewerControlInitialize()
@@ -242,7 +236,7 @@ Partial Friend Class frmMain
             m_oMSClient.GetPlaybackImageWithDateTime(cmbBqCams.SelectedItem, dtpHistorical.Value)
         Else
             m_oMSClient.LiveMode = True
-            EnvironmentManager.Instance.Mode = CType(2, Mode)
+            EnvironmentManager.Instance.Mode = Mode.ClientLive
             m_ImageViewer.Disconnect()
             m_ImageViewer.Dispose()
             Dim nNbrOfOutputs As Int32 = m_oMSClient.GetIOCount(cmbBqCams.SelectedItem.ToString())
@@ -253,11 +247,11 @@ Partial Friend Class frmMain
             End If
             ' Both flags start False, so a message goes out only for a direction the call reports
             ' as available.
-            m_oMSClient.AudioAvailble(cmbBqCams.SelectedItem, BoolResultAudioSend, BoolResultAudioReceive)
-            If BoolResultAudioSend = True Then
+            m_oMSClient.AudioAvailble(cmbBqCams.SelectedItem, bAudioSend, bAudioReceive)
+            If bAudioSend = True Then
                 SendStatus("audio send available")
             End If
-            If BoolResultAudioReceive = True Then
+            If bAudioReceive = True Then
                 SendStatus("audio receive available")
             End If
         End If
@@ -266,8 +260,6 @@ Partial Friend Class frmMain
     End Sub
 
     Private Sub btnHistPic_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnHistPic.Click
-        Dim camItem As Item = TryCast(cmbBqCams.SelectedItem, Item)
-
         lbStatus.Items.Add("EBÜS -> BQA Client: GetHistImg mit Zeit: " & dtpHistorical.Value.ToString)
         m_oMSClient.GetHistoricalPicture(cmbBqCams.SelectedItem, dtpHistorical.Value)
 
@@ -291,7 +283,7 @@ Partial Friend Class frmMain
         ' Frames raised off the UI thread are not marshaled: a message box is shown, the frame is
         ' skipped and m_bSendFrame stays set.
         If Me.InvokeRequired Then
-            MsgBox(("invoke required"))
+            MsgBox("invoke required")
             Return
         End If
         ' The frame is taken from what the viewer shows, not from the event args, and its size is
@@ -316,9 +308,9 @@ Partial Friend Class frmMain
                     sDate = DateAndTimeLib.DAT_DateTimeToCanonicFormat(e.DateTime)
                     Call SendImg(sDate, m_Bitmap.Width, m_Bitmap.Height, VIDEOWINTYP.VWT_HIST, abFrame, bRes)
 
-                    LogMgr.LogMsg(Me, "Playback Bild an EBÜS mit Timestamp: " & sDate.ToString & " SendImg Result: " & bRes.ToString, 2)
-                    LogMgr.LogMsg(Me, "Slider in EBÜS setzen mit Timestamp: " & sDate.ToString, 2)
-                    Call SendStatus("GotHistImgTime=" + sDate.ToString) 'Slider auf zeit setzen
+                    LogMgr.LogMsg(Me, "Playback Bild an EBÜS mit Timestamp: " & sDate & " SendImg Result: " & bRes.ToString, 2)
+                    LogMgr.LogMsg(Me, "Slider in EBÜS setzen mit Timestamp: " & sDate, 2)
+                    Call SendStatus("GotHistImgTime=" + sDate) 'Slider auf zeit setzen
                     ' The flag is cleared only when SendImg reports success, so a failed send is
                     ' retried with the next recorded frame, and GotHistImgTime is sent again each
                     ' time.
@@ -341,15 +333,12 @@ Partial Friend Class frmMain
     End Sub
 
     'Bitmap to Byte-Array
-    Function ConvertImageType(ByVal Image As System.Drawing.Bitmap, _
-        ByVal Format As System.Drawing.Imaging.ImageFormat) As Byte()
-        Dim Img As Byte()
-        Dim MemoryStream As New System.IO.MemoryStream
-        Image.Save(MemoryStream, Format)
+    Function ConvertImageType(ByVal bmp As System.Drawing.Bitmap, _
+        ByVal eFormat As System.Drawing.Imaging.ImageFormat) As Byte()
+        Dim ms As New System.IO.MemoryStream
+        bmp.Save(ms, eFormat)
         ' ToArray returns only the bytes written, not the stream's unused buffer space.
-        Img = MemoryStream.ToArray
-
-        Return Img
+        Return ms.ToArray
     End Function
 
     Private Sub m_ImageViewer_ImageDisplayedEvent(ByVal sender As Object, ByVal e As ImageDisplayedEventArgs) Handles m_ImageViewer.ImageDisplayedEvent

@@ -12,7 +12,7 @@ Imports VideoOS.Platform.SDK.Media
 Partial Class frmMain
     Inherits LorvoRia.cMainBqaClnt
 
-    Public Shared a As New LorvoRia.cAppBqaClient("Milestone", True, False)
+    Public Shared sh_oApp As New LorvoRia.cAppBqaClient("Milestone", True, False)
 
     Private Shared sh_oRcpClntEitp As New LorvoRia.EitpImageClient
 
@@ -33,7 +33,7 @@ Partial Class frmMain
     Private m_bMoveZoomOut As Boolean = False
 
     Public Sub New()
-        MyBase.New(a)
+        MyBase.New(sh_oApp)
 
         ' Dieser Aufruf ist für den Designer erforderlich.
         InitializeComponent()
@@ -70,10 +70,9 @@ Partial Class frmMain
 #Region "Handling Events from EBUE/BÜS"
 
     Private Sub EventHandlerBqaClntUrl(ByVal sUrl As String)
-        Dim sPresetName As String
         Dim iPresetNumber As Integer
         Dim iIOCount As Integer
-        Dim sssPresetNumber As String
+        Dim sPresetStatus As String
         Dim tHistorical As Date
         Dim iIndex As Integer
 
@@ -214,11 +213,10 @@ Partial Class frmMain
         ElseIf (InStr(sUrl, "get presetname") <> 0) Then
             If Integer.TryParse(Mid(sUrl, 15), iIndex) AndAlso iIndex >= 1 AndAlso iIndex <= m_oMSClient.PresetList.Count Then
                 iPresetNumber = iIndex
-                sPresetName = m_oMSClient.PresetList.Item(iPresetNumber - 1).ToString
                 ' Preset numbers are one-based and zero-padded in the reply, e.g. "get
                 ' presetname2" sends "presetname002=" and the name of the second preset.
-                sssPresetNumber = Format("presetname" & iPresetNumber.ToString("D3") & "=" & m_oMSClient.PresetList.Item(iPresetNumber - 1).Name)
-                Call SendStatus(sssPresetNumber)
+                sPresetStatus = "presetname" & iPresetNumber.ToString("D3") & "=" & m_oMSClient.PresetList.Item(iPresetNumber - 1).Name
+                Call SendStatus(sPresetStatus)
             End If
 
         ElseIf (InStr(sUrl, "center=") <> 0) Then
